@@ -1,0 +1,206 @@
+Option Compare Text
+
+Imports BrowserControls
+Imports IniParsing
+
+Namespace AccountSwitcher.Forms
+Partial Class MainForm
+    Inherits System.Windows.Forms.Form
+
+    Dim _checkBoxGroup5() As CheckBox
+
+    Private Sub GetWebOnlineData()
+        Dim _Data As String
+        Dim num As Integer
+
+        _Data = ResolveText(_settings, "Setting", "WebOnline")
+        ' The web pages are set up only when WebOnline is present, numeric and positive.
+        If (_Data = Nothing) Then Exit Sub
+        If ((Not Integer.TryParse(_Data, num))) Then Exit Sub
+        If (num <= 0) Then Exit Sub
+
+        _accountLabels = New String() {"https://web.switcher.example/apps/mas/index.htm",
+                    "https://web.switcher.example/apps/mas/sas.htm",
+                    "https://web.switcher.example/apps/mas/zzz.htm"
+                    }
+    End Sub
+
+    Private Sub OnFormLoad2(sender As Object, e As EventArgs)
+        Dim TabPageLast As Integer?
+
+        InvokeInitializeControls(Me)
+        InvokeApplyLayout(Me)
+
+        ' These three arrays are indexed by tab position (0 to 2), in step with _exitCodes, so
+        ' their order must match the tab order.
+        _accountSettings = New IniFile() {_extraObjectB, _extraObjectC, _appSettings}
+        _browsers = New WebBrowserEvents() {Me.WebBrowserExt1, Me.WebBrowserExt2, Me.WebBrowserExt3}
+        _accountEntries = New ListBox() {Me.ListBox1, Me.ListBox2, Me.ListBox3}
+
+        InvokeConfigureBrowser(Me)
+        InvokeConfigureListBoxes(Me)
+        InvokeConfigureTabs(Me)
+        InvokeConfigureButtons(Me)
+        InvokeConfigureRadioButtons(Me)
+
+        TabPageLast = CInt(ResolveText(_settings, "Setting", "LastTab"))
+
+        If (TabPageLast.HasValue) Then
+            ' Only indexes 0 to 3 are applied, matching the four tabs; anything else keeps the
+            ' designer's tab.
+            If (TabPageLast.Value < 4) Then
+                If (TabPageLast.Value >= 0) Then
+                    Me.TabControl1.SelectedIndex = TabPageLast.Value
+                End If
+            End If
+        End If
+
+        _isClosing = False
+        Me.Text = Me.Text & " v" & My.Application.Info.Version.ToString(3)
+
+        WebBrowserExt4.Navigate(_aboutUrl)
+    End Sub
+
+    Private Sub OnFormClosing(sender As Object, e As FormClosingEventArgs)
+        InvokeLoadSettings(Me)
+        InvokeBindEvents(Me)
+    End Sub
+
+    Private Sub RefreshPageLists(sender As Object, e As EventArgs)
+        Dim page As Integer
+
+        page = TabControl1.SelectedIndex
+        ' Only the first three tabs hold an account list, so the fourth tab gets no focus change.
+        If page < 3 Then
+            CType(_accountEntries, Object())(page).Focus()
+        End If
+    End Sub
+
+    Private Sub SaveLastTab(sender As Object, e As EventArgs)
+        ' The index is stored as text and read back into LastTab on the next load.
+        StoreTextValues(_settings, "Setting", "LastTab", TabControl1.SelectedIndex.ToString)
+    End Sub
+
+    Protected Overrides ReadOnly Property DefaultImeMode As System.Windows.Forms.ImeMode
+        Get
+            ' Controls start with the input method on in half-width mode.
+            Return System.Windows.Forms.ImeMode.OnHalf
+        End Get
+    End Property
+
+    Private Sub DrawPageItem(sender As Object, e As DrawItemEventArgs)
+        Dim DrawText As String
+        Dim DrawTime As Date
+        Dim color_back As Color
+        Dim DrawFont As System.Drawing.Font
+        Dim i As Integer
+
+        e.DrawBackground()
+        ' The list is chosen from the selected tab, not from sender.
+        i = TabControl1.SelectedIndex
+        DrawFont = e.Font
+        color_back = e.ForeColor
+
+        ' The item whose index equals this tab's entry in _exitCodes is drawn bold in the
+        ' highlight color.
+        If (e.Index = CType(_exitCodes, Integer())(i)) Then
+            DrawFont = New System.Drawing.Font(DrawFont, FontStyle.Bold)
+            color_back = Color.FromArgb(255, 10, 168)
+        End If
+
+        ' An index of -1 comes with an empty list; only the background is drawn then.
+        If Not (e.Index > -1) Then Exit Sub
+        If (CType(_accountEntries, Object())(i).Items.Count < 0) Then Exit Sub
+
+        DrawText = CType(_accountEntries, Object())(i).Items(e.Index).ToString()
+
+        ' If the stored time is missing or unparsable, TryParse leaves Date.MinValue, so that date
+        ' is shown.
+        DrawTime = Nothing
+        DateTime.TryParse(ResolveText(CType(_accountSettings, Object())(i), "Time", DrawText), DrawTime)
+
+        ' The "g" format gives short date plus short time in the current culture.
+        e.Graphics.DrawString(DrawText & " = " & DrawTime.ToString("g"), DrawFont, New SolidBrush(color_back), e.Bounds)
+        e.DrawFocusRectangle()
+    End Sub
+
+    Private Sub DrawPageTimeItem(sender As Object, e As DrawItemEventArgs)
+        Dim DrawText As String
+        Dim DrawTime As Date
+        Dim color_back As Color
+        Dim DrawFont As System.Drawing.Font
+
+        e.DrawBackground()
+        DrawFont = e.Font
+        color_back = e.ForeColor
+
+        ' Each of these handlers is tied to one list: index 0 here, 1 and 2 below.
+        If (e.Index = CType(_exitCodes, Integer())(0)) Then
+            DrawFont = New System.Drawing.Font(DrawFont, FontStyle.Bold)
+            color_back = Color.FromArgb(255, 10, 168)
+        End If
+
+        If Not (e.Index > -1) Then Exit Sub
+
+        DrawText = CType(_accountEntries, Object())(0).Items(e.Index).ToString()
+
+        DrawTime = Nothing
+        DateTime.TryParse(ResolveText(CType(_accountSettings, Object())(0), "Time", DrawText), DrawTime)
+
+        e.Graphics.DrawString(DrawText & " = " & DrawTime.ToString("g"), DrawFont, New SolidBrush(color_back), e.Bounds)
+        e.DrawFocusRectangle()
+    End Sub
+
+    Private Sub DrawBrowserItem(sender As Object, e As DrawItemEventArgs)
+        Dim DrawText As String
+        Dim DrawTime As Date
+        Dim color_back As Color
+        Dim DrawFont As System.Drawing.Font
+
+        e.DrawBackground()
+        DrawFont = e.Font
+        color_back = e.ForeColor
+
+        If (e.Index = CType(_exitCodes, Integer())(1)) Then
+            DrawFont = New System.Drawing.Font(DrawFont, FontStyle.Bold)
+            color_back = Color.FromArgb(255, 10, 168)
+        End If
+
+        If Not (e.Index > -1) Then Exit Sub
+
+        DrawText = CType(_accountEntries, Object())(1).Items(e.Index).ToString()
+
+        DrawTime = Nothing
+        DateTime.TryParse(ResolveText(CType(_accountSettings, Object())(1), "Time", DrawText), DrawTime)
+
+        e.Graphics.DrawString(DrawText & " = " & DrawTime.ToString("g"), DrawFont, New SolidBrush(color_back), e.Bounds)
+        e.DrawFocusRectangle()
+    End Sub
+
+    Private Sub DrawHistoryItem(sender As Object, e As DrawItemEventArgs) Handles ListBox3.DrawItem
+        Dim DrawText As String
+        Dim DrawTime As Date
+        Dim color_back As Color
+        Dim DrawFont As System.Drawing.Font
+
+        e.DrawBackground()
+        DrawFont = e.Font
+        color_back = e.ForeColor
+
+        If (e.Index = CType(_exitCodes, Integer())(2)) Then
+            DrawFont = New System.Drawing.Font(DrawFont, FontStyle.Bold)
+            color_back = Color.FromArgb(255, 10, 168)
+        End If
+
+        If Not (e.Index > -1) Then Exit Sub
+
+        DrawText = CType(_accountEntries, Object())(2).Items(e.Index).ToString()
+
+        DrawTime = Nothing
+        DateTime.TryParse(ResolveText(CType(_accountSettings, Object())(2), "Time", DrawText), DrawTime)
+
+        e.Graphics.DrawString(DrawText & " = " & DrawTime.ToString("g"), DrawFont, New SolidBrush(color_back), e.Bounds)
+        e.DrawFocusRectangle()
+    End Sub
+End Class
+End Namespace
