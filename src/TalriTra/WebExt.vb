@@ -108,7 +108,7 @@ Public Class WebExt
 
         Dim files() = IO.Directory.GetFiles(allLnk(index), "*.*", IO.SearchOption.TopDirectoryOnly)
         ' Logical order sorts "2.lnk" before "10.lnk", as Explorer does.
-        Array.Sort(files, AddressOf StrCmpLogicalW)
+        Array.Sort(files, Function(x, y) StrCmpLogicalW(x, y))
         Dim src As String = Nothing
         Dim ini As New IniParsing.IniFile()
         For Each f In files

@@ -137,7 +137,7 @@ Namespace AccountSwitcher.Forms
             StoreTextValues(_settings, "Setting", "PosX", ConvertIntToText(GetControlTop(Me)))
             StoreTextValues(_settings, "Setting", "PosY", ConvertIntToText(GetControlLeft(Me)))
             StoreTextValues(_settings, "Setting", "LastTab", "0")
-            DirectCast(_settings, IniParsing.IniFile).Save(DirectCast(_settingsPath, String), Nothing, True)
+            DirectCast(_settings, IniParsing.IniFile).SaveToFile(DirectCast(_settingsPath, String), Nothing, True)
         End Sub
 
         Private Sub RestoreWindowLayout()
@@ -233,8 +233,8 @@ Namespace AccountSwitcher.Forms
                 AddEntry(Me, _extraObjectC)
             End If
 
-            If FileExists(_appSettingsPath) Then
-                _appSettings = New IniParsing.IniFile(DirectCast(_appSettingsPath, String), Nothing, False)
+            If FileExists(_zenlessSettingsPath) Then
+                _appSettings = New IniParsing.IniFile(DirectCast(_zenlessSettingsPath, String), Nothing, False)
             Else
                 _appSettings = New IniParsing.IniFile()
                 AddEntry(Me, _appSettings)

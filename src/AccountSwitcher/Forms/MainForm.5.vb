@@ -148,7 +148,7 @@ Partial Friend Class MainForm
 
     Private Sub PopulateAccountItems(iniFile As IniParsing.IniFile, accountList As ListBox)
         'Pre-set new value from ini file
-        Dim accountData As Dictionary(Of String, String) = iniFile.GetSection("Data")
+        Dim accountData As Dictionary(Of String, String) = iniFile.Section("Data")
 
         If accountData Is Nothing Then
             Exit Sub
@@ -161,7 +161,7 @@ Partial Friend Class MainForm
 
     Private Sub FillSortedAccounts(iniFile As IniParsing.IniFile, accountList As ListBox, sortList As List(Of String))
         'Pre-set new value from ini file
-        Dim accountData As Dictionary(Of String, String) = iniFile.GetSection("Data")
+        Dim accountData As Dictionary(Of String, String) = iniFile.Section("Data")
 
         If accountData Is Nothing Then
             Exit Sub
@@ -232,13 +232,13 @@ Partial Friend Class MainForm
     End Sub
 
     Private Sub ApplyPathSettings()
-        _settings.Load(_settingsPath, Nothing, True)
+        _settings.SaveToFile(_settingsPath, Nothing, True)
 
-        _extraObjectB.Load(_defaultSettingsXml, Nothing, True)
+        _extraObjectB.SaveToFile(_defaultSettingsXml, Nothing, True)
 
-        _extraObjectC.Load(_accPathName, Nothing, True)
+        _extraObjectC.SaveToFile(_accPathName, Nothing, True)
 
-        _appSettings.Load(_appSettingsPath, Nothing, True)
+        _appSettings.SaveToFile(_zenlessSettingsPath, Nothing, True)
     End Sub
 
 End Class

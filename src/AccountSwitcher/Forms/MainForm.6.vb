@@ -22,7 +22,7 @@ Namespace AccountSwitcher.Forms
             If IsRadioChecked(_radioButtonGroup1(midres)) Then
                 ' The choice is stored only when the international login value can be read;
                 ' otherwise the selection goes back to the CN button of the same tab.
-                If ReadRegistryValue(_globalValues(midres), _lastStartFallback, Nothing) IsNot Nothing Then
+                If ReadRegistryValue(_globalRegistryKeys(midres), _lastStartFallback, Nothing) IsNot Nothing Then
                     ' The choice is written before ApplyIndexChange runs for this tab.
                     StoreTextValues(_accountSettings(midres), "Setting", "Local", "INT")
                     ApplyIndexChange(Me, midres)
@@ -212,6 +212,399 @@ Namespace AccountSwitcher.Forms
 
         Friend Shared Sub SetCheckBox3(ByVal target As Object, ByVal value As Object)
             CType(target, MainForm).CheckBox3 = CType(value, CheckBox)
+        End Sub
+
+        Friend Shared Function GetTabControl(ByVal target As Object) As TabControl
+            Return CType(target, MainForm).TabControl1
+        End Function
+
+        Friend Shared Function GetFirstTextBox(ByVal target As Object) As TextBox
+            Return CType(target, MainForm).TextBox1
+        End Function
+
+        Friend Shared Function GetSecondTextBox(ByVal target As Object) As TextBox
+            Return CType(target, MainForm).TextBox2
+        End Function
+
+        Friend Shared Function GetThirdTextBox(ByVal target As Object) As TextBox
+            Return CType(target, MainForm).TextBox3
+        End Function
+
+        Friend Shared Function GetFirstRadioButton(ByVal target As Object) As RadioButton
+            Return CType(target, MainForm).RadioButton1
+        End Function
+
+        Friend Shared Function GetSecondRadioButton(ByVal target As Object) As RadioButton
+            Return CType(target, MainForm).RadioButton2
+        End Function
+
+        Friend Shared Function GetThirdRadioButton(ByVal target As Object) As RadioButton
+            Return CType(target, MainForm).RadioButton3
+        End Function
+
+        Friend Shared Function GetFourthRadioButton(ByVal target As Object) As RadioButton
+            Return CType(target, MainForm).RadioButton4
+        End Function
+
+        Friend Shared Function GetFifthRadioButton(ByVal target As Object) As RadioButton
+            Return CType(target, MainForm).RadioButton5
+        End Function
+
+        Friend Shared Function GetSixthRadioButton(ByVal target As Object) As RadioButton
+            Return CType(target, MainForm).RadioButton6
+        End Function
+
+        Friend Shared Function GetFirstCheckBox(ByVal target As Object) As CheckBox
+            Return CType(target, MainForm).CheckBox1
+        End Function
+
+        Friend Shared Function GetSecondCheckBox(ByVal target As Object) As CheckBox
+            Return CType(target, MainForm).CheckBox2
+        End Function
+
+        Friend Shared Function GetThirdCheckBox(ByVal target As Object) As CheckBox
+            Return CType(target, MainForm).CheckBox3
+        End Function
+
+        Friend Shared Function GetFourthCheckBox(ByVal target As Object) As CheckBox
+            Return CType(target, MainForm).CheckBox4
+        End Function
+
+        Friend Shared Function GetFifthCheckBox(ByVal target As Object) As CheckBox
+            Return CType(target, MainForm).CheckBox5
+        End Function
+
+        Friend Shared Function GetSixthCheckBox(ByVal target As Object) As CheckBox
+            Return CType(target, MainForm).CheckBox6
+        End Function
+
+        Friend Shared Function GetSeventhCheckBox(ByVal target As Object) As CheckBox
+            Return CType(target, MainForm).CheckBox7
+        End Function
+
+        Friend Shared Function GetEighthCheckBox(ByVal target As Object) As CheckBox
+            Return CType(target, MainForm).CheckBox8
+        End Function
+
+        Friend Shared Function GetNinthCheckBox(ByVal target As Object) As CheckBox
+            Return CType(target, MainForm).CheckBox9
+        End Function
+
+        Friend Shared Function GetFirstListBox(ByVal target As Object) As ListBox
+            Return CType(target, MainForm).ListBox1
+        End Function
+
+        Friend Shared Function GetSecondListBox(ByVal target As Object) As ListBox
+            Return CType(target, MainForm).ListBox2
+        End Function
+
+        Friend Shared Function GetThirdListBox(ByVal target As Object) As ListBox
+            Return CType(target, MainForm).ListBox3
+        End Function
+
+        Friend Shared Function GetFourthWebBrowser(ByVal target As Object) As BrowserControls.WebBrowserEvents
+            Return CType(target, MainForm).WebBrowserExt4
+        End Function
+
+        Friend Shared Function GetTabSelectedIndex(ByVal target As Object) As Integer
+            Return CType(target, TabControl).SelectedIndex
+        End Function
+
+        Friend Shared Sub SetTabSelectedIndex(ByVal target As Object, ByVal value As Integer)
+            CType(target, TabControl).SelectedIndex = value
+        End Sub
+
+        Friend Shared Function GetTabCount(ByVal target As Object) As Integer
+            Return CType(target, TabControl).TabCount
+        End Function
+
+        Friend Shared Function GetControlWidth(ByVal target As Object) As Integer
+            Return CType(target, Control).Width
+        End Function
+
+        Friend Shared Sub SetControlWidth(ByVal target As Object, ByVal value As Integer)
+            CType(target, Control).Width = value
+        End Sub
+
+        Friend Shared Function GetControlHeight(ByVal target As Object) As Integer
+            Return CType(target, Control).Height
+        End Function
+
+        Friend Shared Sub SetControlHeight(ByVal target As Object, ByVal value As Integer)
+            CType(target, Control).Height = value
+        End Sub
+
+        Friend Shared Function GetControlTop(ByVal target As Object) As Integer
+            Return CType(target, Control).Top
+        End Function
+
+        Friend Shared Sub SetControlTop(ByVal target As Object, ByVal value As Integer)
+            CType(target, Control).Top = value
+        End Sub
+
+        Friend Shared Function GetControlLeft(ByVal target As Object) As Integer
+            Return CType(target, Control).Left
+        End Function
+
+        Friend Shared Sub SetControlLeft(ByVal target As Object, ByVal value As Integer)
+            CType(target, Control).Left = value
+        End Sub
+
+        Friend Shared Function GetWindowState(ByVal target As Object) As FormWindowState
+            Return CType(target, Form).WindowState
+        End Function
+
+        Friend Shared Sub SetWindowState(ByVal target As Object, ByVal value As FormWindowState)
+            CType(target, Form).WindowState = value
+        End Sub
+
+        Friend Shared Function IsRadioChecked(ByVal target As Object) As Boolean
+            Return CType(target, RadioButton).Checked
+        End Function
+
+        Friend Shared Sub SetRadioChecked(ByVal target As Object, ByVal value As Boolean)
+            CType(target, RadioButton).Checked = value
+        End Sub
+
+        Friend Shared Function IsControlFocused(ByVal target As Object) As Boolean
+            Return CType(target, Control).Focused
+        End Function
+
+        Friend Shared Sub FocusControl(ByVal target As Object)
+            CType(target, Control).Focus()
+        End Sub
+
+        Friend Shared Sub CloseWindow(ByVal target As Object)
+            CType(target, Form).Close()
+        End Sub
+
+        Friend Shared Function GetKeyModifiers(ByVal target As Object) As Keys
+            Return CType(target, KeyEventArgs).Modifiers
+        End Function
+
+        Friend Shared Function GetKeyCode(ByVal target As Object) As Keys
+            Return CType(target, KeyEventArgs).KeyCode
+        End Function
+
+        Friend Shared Function GetPreviewModifiers(ByVal target As Object) As Keys
+            Return CType(target, PreviewKeyDownEventArgs).Modifiers
+        End Function
+
+        Friend Shared Function GetPreviewKeyCode(ByVal target As Object) As Keys
+            Return CType(target, PreviewKeyDownEventArgs).KeyCode
+        End Function
+
+        Friend Shared Function GetPreviewCtrlPressed(ByVal target As Object) As Boolean
+            Return CType(target, PreviewKeyDownEventArgs).Control
+        End Function
+
+        Friend Shared Function GetPreviewShiftPressed(ByVal target As Object) As Boolean
+            Return CType(target, PreviewKeyDownEventArgs).Shift
+        End Function
+
+        Friend Shared Sub SetIsInputKey(ByVal target As Object, ByVal value As Boolean)
+            CType(target, PreviewKeyDownEventArgs).IsInputKey = value
+        End Sub
+
+        Friend Shared Sub NavigateBrowser2(ByVal target As Object, ByVal url As String)
+            CType(target, WebBrowser).Navigate(url)
+        End Sub
+
+        Friend Shared Sub NavigateBrowser(ByVal target As Object, ByVal url As Uri)
+            CType(target, WebBrowser).Navigate(url)
+        End Sub
+
+        Friend Shared Function GetBrowserUrl(ByVal target As Object) As Uri
+            Return CType(target, WebBrowser).Url
+        End Function
+
+        Friend Shared Function GetBrowserDocument(ByVal target As Object) As HtmlDocument
+            Return CType(target, WebBrowser).Document
+        End Function
+
+        Friend Shared Function GetBrowserReadyState(ByVal target As Object) As WebBrowserReadyState
+            Return CType(target, WebBrowser).ReadyState
+        End Function
+
+        Friend Shared Sub SetScriptingObject(ByVal target As Object, ByVal value As Object)
+            CType(target, WebBrowser).ObjectForScripting = value
+        End Sub
+
+        Friend Shared Function GetActiveElement(ByVal target As Object) As HtmlElement
+            Return CType(target, HtmlDocument).ActiveElement
+        End Function
+
+        Friend Shared Function GetElementTagName(ByVal target As Object) As String
+            Return CType(target, HtmlElement).TagName
+        End Function
+
+        Friend Shared Function FindElementById(ByVal target As Object, ByVal id As String) As HtmlElement
+            Return CType(target, HtmlDocument).GetElementById(id)
+        End Function
+
+        Friend Shared Function ReadElementAttribute(ByVal target As Object, ByVal name As String) As String
+            Return CType(target, HtmlElement).GetAttribute(name)
+        End Function
+
+        Friend Shared Sub WriteElementAttribute(ByVal target As Object, ByVal name As String, ByVal value As String)
+            CType(target, HtmlElement).SetAttribute(name, value)
+        End Sub
+
+        Friend Shared Sub RunDocumentScript(ByVal target As Object, ByVal name As String)
+            CType(target, HtmlDocument).InvokeScript(name)
+        End Sub
+
+        Friend Shared Function ReadWrappedValue(ByVal target As Object) As String
+            Return CType(target, BrowserControls.WebBrowserEvents.NavigationEventArgs).Url
+        End Function
+
+        Friend Shared Sub SetCancelFlag(ByVal target As Object, ByVal value As Boolean)
+            CType(target, BrowserControls.WebBrowserEvents.NavigationEventArgs).Cancel = value
+        End Sub
+
+        Friend Shared Function ResolveText(ByVal target As Object, ByVal section As String, ByVal key As String) As String
+            Return CType(target, IniParsing.IniFile).FindValue(section, key)
+        End Function
+
+        Friend Shared Sub StoreTextValues(ByVal target As Object, ByVal section As String, ByVal key As String, ByVal value As String)
+            CType(target, IniParsing.IniFile).StoreValue(section, key, value)
+        End Sub
+
+        Friend Shared Sub StoreEntryPair(ByVal target As Object, ByVal section As String, ByVal key As String)
+            CType(target, IniParsing.IniFile).RemoveKey(section, key)
+        End Sub
+
+        Friend Shared Sub ApplyEntryValue(ByVal target As Object, ByVal line As String)
+            CType(target, IniParsing.IniFile).ParseLine(line)
+        End Sub
+
+        Friend Shared Function ConvertIntToText(ByVal value As Integer) As String
+            Return value.ToString()
+        End Function
+
+        Friend Shared Function ParseInteger(ByVal text As String) As Integer?
+            Dim value As Integer
+            If Integer.TryParse(text, value) Then
+                Return value
+            End If
+            Return Nothing
+        End Function
+
+        Friend Shared Function ToDoubleValue(ByVal text As String) As Double
+            Return Val(text)
+        End Function
+
+        Friend Shared Function CompareStrings(ByVal first As String, ByVal second As String, ByVal ignoreCase As Boolean) As Integer
+            Return String.Compare(first, second, ignoreCase)
+        End Function
+
+        Friend Shared Function FileExists(ByVal path As String) As Boolean
+            Return System.IO.File.Exists(path)
+        End Function
+
+        Friend Shared Function ReadRegistryValue(ByVal key As String, ByVal valueName As String, ByVal defaultValue As Object) As Object
+            Return Microsoft.Win32.Registry.GetValue(key, valueName, defaultValue)
+        End Function
+
+        Friend Shared Sub ShowMessageBox(ByVal prompt As String, ByVal style As MsgBoxStyle, ByVal title As Object)
+            MsgBox(prompt, style, title)
+        End Sub
+
+        Friend Shared Sub PlayBeep()
+            Beep()
+        End Sub
+
+        Friend Shared Sub StartProcess(ByVal target As String)
+            Process.Start(target)
+        End Sub
+
+        Friend Shared Sub SendKeystrokes(ByVal keys As String)
+            SendKeys.Send(keys)
+        End Sub
+
+        Friend Shared Sub ForwardToShared(ByVal path As String)
+            ShellLinks.ShellLinkHelper.OpenFolderAndSelect(path)
+        End Sub
+
+        Friend Shared Sub InvokeInitializeControls(ByVal target As Object)
+            CType(target, MainForm).LoadSettings()
+        End Sub
+
+        Friend Shared Sub InvokeApplyLayout(ByVal target As Object)
+            CType(target, MainForm).LoadSettingsStores()
+        End Sub
+
+        Friend Shared Sub InvokeConfigureBrowser(ByVal target As Object)
+            CType(target, MainForm).GetWebOnlineData()
+        End Sub
+
+        Friend Shared Sub InvokeConfigureListBoxes(ByVal target As Object)
+            CType(target, MainForm).LoadAccountList()
+        End Sub
+
+        Friend Shared Sub InvokeConfigureTabs(ByVal target As Object)
+            CType(target, MainForm).InitializeWebExtensions()
+        End Sub
+
+        Friend Shared Sub InvokeConfigureButtons(ByVal target As Object)
+            CType(target, MainForm).RestoreWindowLayout()
+        End Sub
+
+        Friend Shared Sub InvokeConfigureRadioButtons(ByVal target As Object)
+            CType(target, MainForm).LoadSettingsControls()
+        End Sub
+
+        Friend Shared Sub InvokeLoadSettings(ByVal target As Object)
+            CType(target, MainForm).SaveAccountSortOrder()
+        End Sub
+
+        Friend Shared Sub InvokeBindEvents(ByVal target As Object)
+            CType(target, MainForm).ApplyPathSettings()
+        End Sub
+
+        Friend Shared Sub InvokeLoadAction(ByVal target As Object)
+            CType(target, MainForm).ApplyPageScript()
+        End Sub
+
+        Friend Shared Sub OpenSettings(ByVal target As Object)
+            CType(target, MainForm).ApplyHideContext()
+        End Sub
+
+        Friend Shared Sub ResetViewState(ByVal target As Object)
+            CType(target, MainForm).StoreWindowBounds()
+        End Sub
+
+        Friend Shared Sub RunCleanup(ByVal target As Object)
+            CType(target, MainForm).SaveWindowLayout()
+        End Sub
+
+        Friend Shared Sub InvokeWebExtAction(ByVal target As Object)
+            CType(target, TalriTra.WebExt).LoadWallpaperFiles()
+        End Sub
+
+        Friend Shared Sub AddEntry(ByVal target As Object, ByVal store As Object)
+            CType(target, MainForm).LogSettings(CType(store, IniParsing.IniFile))
+        End Sub
+
+        Friend Shared Sub AppendListEntries(ByVal target As Object, ByVal store As Object, ByVal list As Object)
+            CType(target, MainForm).PopulateAccountItems(CType(store, IniParsing.IniFile), CType(list, ListBox))
+        End Sub
+
+        Friend Shared Sub BindCheckBoxLabel(ByVal target As Object, ByVal box As Object, ByVal value As String)
+            CType(target, MainForm).ApplyCheckBoxSetting(CType(box, CheckBox), value)
+        End Sub
+
+        Friend Shared Sub ApplyCheckBoxLabel(ByVal target As Object, ByVal box As Object, ByVal key As String, ByVal index As Integer)
+            CType(target, MainForm).SaveCheckBoxSetting(CType(box, CheckBox), key, index)
+        End Sub
+
+        ''' <summary>
+        ''' Writes the store of game index to its file, as ApplyPathSettings does on close.
+        ''' </summary>
+        Friend Shared Sub ApplyIndexChange(ByVal target As Object, ByVal index As Integer)
+            Dim form As MainForm = CType(target, MainForm)
+            Dim paths As String() = {form._defaultSettingsXml, form._accPathName, form._zenlessSettingsPath}
+            CType(form._accountSettings(index), IniParsing.IniFile).SaveToFile(paths(index), Nothing, True)
         End Sub
     End Class
 End Namespace
