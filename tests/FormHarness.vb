@@ -29,4 +29,46 @@ Friend Module FormHarness
     Friend Function ReadIni(ByVal name As String, ByVal key As String) As String
         Return New IniFile(IniPath(name), Nothing, False).FindValue("Setting", key)
     End Function
+
+    ''' <summary>
+    ''' Runs action while a timer closes every other window that opens (a MsgBox is modal), and
+    ''' gives the number closed.
+    ''' </summary>
+    Friend Function CloseDialogsDuring(ByVal action As Action) As Integer
+        Dim closed As Integer = 0
+        Using closer As New Timer With {.Interval = 200}
+            AddHandler closer.Tick, Sub()
+                                        For Each dialog In Application.OpenForms.OfType(Of Form)().Where(Function(f) TypeOf f IsNot MainForm).ToArray()
+                                            closed += 1
+                                            dialog.Close()
+                                        Next
+                                    End Sub
+            closer.Start()
+            action()
+        End Using
+        Return closed
+    End Function
+
+    ''' <summary>
+    ''' The bytes of a .lnk file: header, an empty ID list, and LinkInfo with LocalBasePath and
+    ''' CommonPathSuffix.
+    ''' </summary>
+    Friend Function ShortcutBytes(ByVal basePath As String, ByVal suffix As String) As Byte()
+        Dim stream As New MemoryStream()
+        Dim writer As New BinaryWriter(stream)
+        Dim pathBytes As Byte() = Text.Encoding.Default.GetBytes(basePath & vbNullChar)
+        Dim suffixBytes As Byte() = Text.Encoding.Default.GetBytes(suffix & vbNullChar)
+        writer.Write(&H4C)
+        writer.Write(New Guid("00021401-0000-0000-C000-000000000046").ToByteArray())
+        writer.Write(3)
+        writer.Write(New Byte(51) {})
+        writer.Write(CShort(2))
+        writer.Write(CShort(0))
+        For Each field In {&H1C + pathBytes.Length + suffixBytes.Length, &H1C, 1, 0, &H1C, 0, &H1C + pathBytes.Length}
+            writer.Write(field)
+        Next
+        writer.Write(pathBytes)
+        writer.Write(suffixBytes)
+        Return stream.ToArray()
+    End Function
 End Module

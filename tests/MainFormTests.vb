@@ -68,19 +68,8 @@ Public Class MainFormTests
             form.RadioButton1.Checked = True
             Assert.Equal("INT", ReadIni("setting-gs.ini", "Local"))
             File.Delete(IniPath("setting-gs.ini"))
-            Dim closed As New List(Of String)
-            Using closer As New Timer With {.Interval = 200}
-                AddHandler closer.Tick, Sub()
-                                            For Each dialog In Application.OpenForms.OfType(Of Form)().Where(Function(f) TypeOf f IsNot MainForm).ToArray()
-                                                closed.Add(dialog.Text)
-                                                dialog.Close()
-                                            Next
-                                        End Sub
-                closer.Start()
-                form.RadioButton2.Checked = True
-            End Using
+            Assert.Equal(1, CloseDialogsDuring(Sub() form.RadioButton2.Checked = True))
             Assert.True(form.RadioButton1.Checked)
-            Assert.Equal(1, closed.Count)
             Assert.False(File.Exists(IniPath("setting-gs.ini")))
             form.Close()
         Finally
