@@ -104,3 +104,36 @@ Public Class MainFormTests
         Assert.True(form.IsDisposed)
     End Sub
 End Class
+
+Public Class PageTests
+    Private Shared Function RaiseBrowserEvent(ByVal browser As BrowserControls.WebBrowserEvents, ByVal name As String, ByVal args As Object()) As Boolean
+        GetType(BrowserControls.WebBrowserEvents).GetMethod(name, Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(browser, args)
+        Return CBool(args(args.Length - 1))
+    End Function
+
+    <Fact>
+    Public Sub PagesGetWebExtAndLinksAreKeptOut()
+        ResetIniFiles()
+        Dim form As MainForm = StartForm()
+        Dim browsers = {form.WebBrowserExt1, form.WebBrowserExt2, form.WebBrowserExt3}
+        Assert.IsType(Of TalriTra.WebExt)(browsers(0).ObjectForScripting)
+        Assert.All(browsers, Sub(b) Assert.Same(browsers(0).ObjectForScripting, b.ObjectForScripting))
+        Assert.All({"index.htm", "sas.htm", "zzz.htm"}, Sub(page) Assert.True(File.Exists(Path.Combine(Application.StartupPath, "html", page))))
+        Assert.True(RaiseBrowserEvent(form.WebBrowserExt4, "OnNewWindow3", {"file:///etc/hosts", False}))
+        form.Close()
+    End Sub
+
+    <Fact>
+    Public Sub NavigatingHandlersCancel()
+        Dim browser As New BrowserControls.WebBrowserEvents()
+        Dim seen As String = Nothing
+        AddHandler browser.Navigating, Sub(sender, e)
+                                           seen = e.Url & " " & e.TargetFrame
+                                           e.Cancel = True
+                                       End Sub
+        Assert.True(RaiseBrowserEvent(browser, "OnBeforeNavigate2", {"https://site.example/", "top", False}))
+        Assert.Equal("https://site.example/ top", seen)
+        browser.FeatureEnabled = False
+        Assert.False(browser.FeatureEnabled)
+    End Sub
+End Class
