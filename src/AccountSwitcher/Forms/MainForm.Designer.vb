@@ -22,8 +22,6 @@ Partial Class MainForm
     Friend WithEvents Button17 As System.Windows.Forms.Button
     Friend WithEvents TextBox3 As System.Windows.Forms.TextBox
 
-
-    'Windows 窗体设计器所必需的
     'NOTE: 以下过程是 Windows 窗体设计器所必需的
     <System.Diagnostics.DebuggerStepThrough()> _
     Private Sub InitializeComponent()
@@ -134,7 +132,6 @@ Partial Class MainForm
         '
         'MainForm
         '
-        Me.ClientSize = New System.Drawing.Size(692, 621)
         Me.Size = New System.Drawing.Size(708, 660)
         Me.Controls.Add(Me.TabControl1)
         Me.KeyPreview = True
