@@ -14,6 +14,8 @@ Public Class IniFileTests
         ini.ParseLine("[Time] b = y")
         ini.ParseLine("c=z")
         Assert.Equal({"y", "z"}, {ini.FindValue("Time", "b"), ini.FindValue("@", "c")})
+        ini.ParseText("d=w")
+        Assert.Equal({"1", "w"}, {ini.FindValue("@", "top"), ini.FindValue("@", "d")})
     End Sub
 
     <Fact>

@@ -56,6 +56,11 @@ Public Class MainFormTests
         form.TabControl1.SelectedIndex = 1
         form.Close()
         Assert.Equal("1", ReadIni("setting.ini", "LastTab"))
+        ResetIniFiles("setting.ini", "[Setting]" & vbLf & "LastTab=x")
+        form = StartForm()
+        Assert.Equal(0, form.TabControl1.SelectedIndex)
+        Assert.Matches(" v\d+\.\d+\.\d+$", form.Text)
+        form.Close()
     End Sub
 
     <Fact>

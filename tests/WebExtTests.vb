@@ -35,6 +35,7 @@ Public Class WebExtTests
         Dim chosen As String = ext.rndWallpaper(1)
         Assert.Contains(chosen, pool)
         Assert.Equal(chosen, ext._selectedWallpapers(0).Replace("\", "/"))
+        Assert.Contains(ext.rndWallpaper(0), pool.Take(2))
         WriteFiles(Beside("wallpaper", "hs"), "d.gif")
         ext.LoadWallpaperFiles()
         Assert.Equal(3, ext.hasWallpaper(2))

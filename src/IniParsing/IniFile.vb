@@ -161,12 +161,14 @@ Friend Class IniFile
                 Else
                     lineMatch = Regex.Match(line, keyValuePattern, options)
                     If lineMatch.Success Then
-                        ' Only pairs before the first header reach here. They get a new "@" map,
-                        ' which replaces any "@" map already held.
+                        ' Only pairs before the first header reach here. They go to the "@" map,
+                        ' which is reused when already held, as named sections are.
                         If currentSection Is Nothing Then
                             sectionName = "@"
-                            currentSection = New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
-                            _sections(sectionName) = currentSection
+                            If Not _sections.ContainsKey(sectionName) Then
+                                _sections(sectionName) = New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
+                            End If
+                            currentSection = _sections(sectionName)
                         End If
                         currentSection(lineMatch.Groups(1).Value) = lineMatch.Groups(2).Value
                     End If

@@ -70,8 +70,9 @@ Public Class WebExt
         Else
             n = allPictures(0)(i)
         End If
-        ' Index 1..3 maps to slots 0..2 of the three-slot array.
-        _selectedWallpapers(index - 1) = n
+        ' Index 1..3 maps to slots 0..2 of the three-slot array. The shared-only pool (index 0)
+        ' belongs to no tab, so it fills no slot.
+        If index > 0 Then _selectedWallpapers(index - 1) = n
         Return n.Replace("\", "/")
     End Function
     Private Shared Function rnd(ByVal min As Integer, ByVal max As Integer) As Integer

@@ -43,7 +43,7 @@ Partial Class MainForm
         InvokeConfigureButtons(Me)
         InvokeConfigureRadioButtons(Me)
 
-        TabPageLast = CInt(ResolveText(_settings, "Setting", "LastTab"))
+        TabPageLast = ParseInteger(ResolveText(_settings, "Setting", "LastTab"))
 
         If (TabPageLast.HasValue) Then
             ' Only indexes 0 to 3 are applied, matching the four tabs; anything else keeps the
@@ -120,7 +120,10 @@ Partial Class MainForm
         DateTime.TryParse(ResolveText(CType(_accountSettings, Object())(i), "Time", DrawText), DrawTime)
 
         ' The "g" format gives short date plus short time in the current culture.
-        e.Graphics.DrawString(DrawText & " = " & DrawTime.ToString("g"), DrawFont, New SolidBrush(color_back), e.Bounds)
+        Using brush As New SolidBrush(color_back)
+            e.Graphics.DrawString(DrawText & " = " & DrawTime.ToString("g"), DrawFont, brush, e.Bounds)
+        End Using
+        If DrawFont IsNot e.Font Then DrawFont.Dispose()
         e.DrawFocusRectangle()
     End Sub
 
@@ -147,7 +150,10 @@ Partial Class MainForm
         DrawTime = Nothing
         DateTime.TryParse(ResolveText(CType(_accountSettings, Object())(0), "Time", DrawText), DrawTime)
 
-        e.Graphics.DrawString(DrawText & " = " & DrawTime.ToString("g"), DrawFont, New SolidBrush(color_back), e.Bounds)
+        Using brush As New SolidBrush(color_back)
+            e.Graphics.DrawString(DrawText & " = " & DrawTime.ToString("g"), DrawFont, brush, e.Bounds)
+        End Using
+        If DrawFont IsNot e.Font Then DrawFont.Dispose()
         e.DrawFocusRectangle()
     End Sub
 
@@ -173,7 +179,10 @@ Partial Class MainForm
         DrawTime = Nothing
         DateTime.TryParse(ResolveText(CType(_accountSettings, Object())(1), "Time", DrawText), DrawTime)
 
-        e.Graphics.DrawString(DrawText & " = " & DrawTime.ToString("g"), DrawFont, New SolidBrush(color_back), e.Bounds)
+        Using brush As New SolidBrush(color_back)
+            e.Graphics.DrawString(DrawText & " = " & DrawTime.ToString("g"), DrawFont, brush, e.Bounds)
+        End Using
+        If DrawFont IsNot e.Font Then DrawFont.Dispose()
         e.DrawFocusRectangle()
     End Sub
 
@@ -199,7 +208,10 @@ Partial Class MainForm
         DrawTime = Nothing
         DateTime.TryParse(ResolveText(CType(_accountSettings, Object())(2), "Time", DrawText), DrawTime)
 
-        e.Graphics.DrawString(DrawText & " = " & DrawTime.ToString("g"), DrawFont, New SolidBrush(color_back), e.Bounds)
+        Using brush As New SolidBrush(color_back)
+            e.Graphics.DrawString(DrawText & " = " & DrawTime.ToString("g"), DrawFont, brush, e.Bounds)
+        End Using
+        If DrawFont IsNot e.Font Then DrawFont.Dispose()
         e.DrawFocusRectangle()
     End Sub
 End Class
