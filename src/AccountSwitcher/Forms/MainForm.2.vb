@@ -102,8 +102,8 @@ Partial Class MainForm
         color_back = e.ForeColor
 
         ' The item whose index equals this tab's entry in _exitCodes is drawn bold in the
-        ' highlight color.
-        If (e.Index = CType(_exitCodes, Integer())(i)) Then
+        ' highlight color. Index -1 draws no text, so it gets no bold font to dispose.
+        If (e.Index = CType(_exitCodes, Integer())(i) AndAlso e.Index > -1) Then
             DrawFont = New System.Drawing.Font(DrawFont, FontStyle.Bold)
             color_back = Color.FromArgb(255, 10, 168)
         End If
@@ -138,7 +138,7 @@ Partial Class MainForm
         color_back = e.ForeColor
 
         ' Each of these handlers is tied to one list: index 0 here, 1 and 2 below.
-        If (e.Index = CType(_exitCodes, Integer())(0)) Then
+        If (e.Index = CType(_exitCodes, Integer())(0) AndAlso e.Index > -1) Then
             DrawFont = New System.Drawing.Font(DrawFont, FontStyle.Bold)
             color_back = Color.FromArgb(255, 10, 168)
         End If
@@ -167,7 +167,7 @@ Partial Class MainForm
         DrawFont = e.Font
         color_back = e.ForeColor
 
-        If (e.Index = CType(_exitCodes, Integer())(1)) Then
+        If (e.Index = CType(_exitCodes, Integer())(1) AndAlso e.Index > -1) Then
             DrawFont = New System.Drawing.Font(DrawFont, FontStyle.Bold)
             color_back = Color.FromArgb(255, 10, 168)
         End If
@@ -196,7 +196,7 @@ Partial Class MainForm
         DrawFont = e.Font
         color_back = e.ForeColor
 
-        If (e.Index = CType(_exitCodes, Integer())(2)) Then
+        If (e.Index = CType(_exitCodes, Integer())(2) AndAlso e.Index > -1) Then
             DrawFont = New System.Drawing.Font(DrawFont, FontStyle.Bold)
             color_back = Color.FromArgb(255, 10, 168)
         End If
