@@ -101,15 +101,16 @@ Partial Class MainForm
         DrawFont = e.Font
         color_back = e.ForeColor
 
+        ' An index of -1 comes with an empty list; only the background is drawn then.
+        If Not (e.Index > -1) Then Exit Sub
+
         ' The item whose index equals this tab's entry in _exitCodes is drawn bold in the
-        ' highlight color. Index -1 draws no text, so it gets no bold font to dispose.
-        If (e.Index = CType(_exitCodes, Integer())(i) AndAlso e.Index > -1) Then
+        ' highlight color.
+        If (e.Index = CType(_exitCodes, Integer())(i)) Then
             DrawFont = New System.Drawing.Font(DrawFont, FontStyle.Bold)
             color_back = Color.FromArgb(255, 10, 168)
         End If
 
-        ' An index of -1 comes with an empty list; only the background is drawn then.
-        If Not (e.Index > -1) Then Exit Sub
         If (CType(_accountEntries, Object())(i).Items.Count < 0) Then Exit Sub
 
         DrawText = CType(_accountEntries, Object())(i).Items(e.Index).ToString()
@@ -137,13 +138,13 @@ Partial Class MainForm
         DrawFont = e.Font
         color_back = e.ForeColor
 
+        If Not (e.Index > -1) Then Exit Sub
+
         ' Each of these handlers is tied to one list: index 0 here, 1 and 2 below.
-        If (e.Index = CType(_exitCodes, Integer())(0) AndAlso e.Index > -1) Then
+        If (e.Index = CType(_exitCodes, Integer())(0)) Then
             DrawFont = New System.Drawing.Font(DrawFont, FontStyle.Bold)
             color_back = Color.FromArgb(255, 10, 168)
         End If
-
-        If Not (e.Index > -1) Then Exit Sub
 
         DrawText = CType(_accountEntries, Object())(0).Items(e.Index).ToString()
 
@@ -167,12 +168,12 @@ Partial Class MainForm
         DrawFont = e.Font
         color_back = e.ForeColor
 
-        If (e.Index = CType(_exitCodes, Integer())(1) AndAlso e.Index > -1) Then
+        If Not (e.Index > -1) Then Exit Sub
+
+        If (e.Index = CType(_exitCodes, Integer())(1)) Then
             DrawFont = New System.Drawing.Font(DrawFont, FontStyle.Bold)
             color_back = Color.FromArgb(255, 10, 168)
         End If
-
-        If Not (e.Index > -1) Then Exit Sub
 
         DrawText = CType(_accountEntries, Object())(1).Items(e.Index).ToString()
 
@@ -196,12 +197,12 @@ Partial Class MainForm
         DrawFont = e.Font
         color_back = e.ForeColor
 
-        If (e.Index = CType(_exitCodes, Integer())(2) AndAlso e.Index > -1) Then
+        If Not (e.Index > -1) Then Exit Sub
+
+        If (e.Index = CType(_exitCodes, Integer())(2)) Then
             DrawFont = New System.Drawing.Font(DrawFont, FontStyle.Bold)
             color_back = Color.FromArgb(255, 10, 168)
         End If
-
-        If Not (e.Index > -1) Then Exit Sub
 
         DrawText = CType(_accountEntries, Object())(2).Items(e.Index).ToString()
 
