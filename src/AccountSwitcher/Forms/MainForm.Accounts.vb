@@ -52,21 +52,21 @@ Partial Friend Class MainForm
                 StoreTextValues(_accountSettings(i), "Setting", "ExecWithAcc", "0")
                 accCheckBoxes(i).Checked = False
             Else
-                BindCheckBoxLabel(Me, accCheckBoxes(i), ResolveText(_accountSettings(i), "Setting", "ExecWithAcc"))
+                ApplyCheckBoxSetting(accCheckBoxes(i), ResolveText(_accountSettings(i), "Setting", "ExecWithAcc"))
             End If
 
             If ResolveText(_accountSettings(i), "Setting", "ExecWithTsk") = Nothing Then
                 StoreTextValues(_accountSettings(i), "Setting", "ExecWithTsk", "0")
                 taskCheckBoxes(i).Checked = False
             Else
-                BindCheckBoxLabel(Me, taskCheckBoxes(i), ResolveText(_accountSettings(i), "Setting", "ExecWithTsk"))
+                ApplyCheckBoxSetting(taskCheckBoxes(i), ResolveText(_accountSettings(i), "Setting", "ExecWithTsk"))
             End If
 
             If ResolveText(_accountSettings(i), "Setting", "ExecWithCls") = Nothing Then
                 StoreTextValues(_accountSettings(i), "Setting", "ExecWithCls", "0")
                 closeCheckBoxes(i).Checked = False
             Else
-                BindCheckBoxLabel(Me, closeCheckBoxes(i), ResolveText(_accountSettings(i), "Setting", "ExecWithCls"))
+                ApplyCheckBoxSetting(closeCheckBoxes(i), ResolveText(_accountSettings(i), "Setting", "ExecWithCls"))
             End If
         Next
     End Sub
@@ -104,7 +104,7 @@ Partial Friend Class MainForm
 
         ' Writes "1" or "0", which ApplyCheckBoxSetting reads back as checked or unchecked.
         StoreTextValues(_accountSettings(index), "Setting", key, If(checkBox.Checked, "1", "0"))
-        ApplyIndexChange(Me, index)
+        SaveGameSettings(index)
     End Sub
 
     Private Sub LoadAccountList()
@@ -125,11 +125,11 @@ Partial Friend Class MainForm
                     FillSortedAccounts(DirectCast(_accountSettings(i), IniParsing.IniFile), DirectCast(_accountEntries(i), ListBox), sortList)
                 Else
                     'No sort index
-                    AppendListEntries(Me, _accountSettings(i), _accountEntries(i))
+                    PopulateAccountItems(_accountSettings(i), _accountEntries(i))
                 End If
             Else
                 'No sort index
-                AppendListEntries(Me, _accountSettings(i), _accountEntries(i))
+                PopulateAccountItems(_accountSettings(i), _accountEntries(i))
             End If
 
             lastAccount = ResolveText(_accountSettings(i), "Setting", "AccLast")
@@ -206,7 +206,7 @@ Partial Friend Class MainForm
             ' The scripting object is set before navigating, so it is already in place when the
             ' page loads.
             SetScriptingObject(_browsers(index), _webExt)
-            NavigateBrowser2(_browsers(index), _accountLabels(index))
+            _browsers(index).Navigate(_accountLabels(index))
         Next
     End Sub
 
@@ -226,12 +226,12 @@ Partial Friend Class MainForm
                 ' would come back as separate names.
                 StoreTextValues(_accountSettings(i), "Setting", "AccSort", String.Join(",", sortList))
             Else
-                StoreEntryPair(_accountSettings(i), "Setting", "AccSort")
+                DirectCast(_accountSettings(i), IniParsing.IniFile).RemoveKey("Setting", "AccSort")
             End If
         Next
     End Sub
 
-    Private Sub ApplyPathSettings()
+    Private Sub SaveSettingsFiles()
         _settings.SaveToFile(_settingsPath, Nothing, True)
 
         _extraObjectB.SaveToFile(_defaultSettingsXml, Nothing, True)

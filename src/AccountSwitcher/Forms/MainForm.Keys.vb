@@ -2,7 +2,7 @@ Namespace AccountSwitcher.Forms
 Partial Friend Class MainForm
 	Inherits Form
 
-	Private _browsers As Object()
+	Private _browsers As BrowserControls.WebBrowserEvents()
 	Private _accountEntries As Object()
 	Private _webExt As TalriTra.WebExt
 
@@ -20,25 +20,25 @@ Partial Friend Class MainForm
 			' Only tabs 0 to 2 index the per-account arrays. Tab 3 uses the fourth browser and the
 			' about address, and a higher index does nothing.
 			If s < 3 Then
-				NavigateBrowser2(_browsers(s), _accountLabels(s))
+				_browsers(s).Navigate(_accountLabels(s))
 			ElseIf s = 3 Then
-				NavigateBrowser2(GetFourthWebBrowser(Me), _aboutUrl)
+				WebBrowserExt4.Navigate(_aboutUrl)
 			End If
 
 		Case Keys.F2
-			Call InvokeLoadAction(Me)
+			Call ApplyPageScript()
 
 		Case Keys.F3 ' open the selected wallpaper
 			Dim s As Integer = GetTabSelectedIndex(GetTabControl(Me))
 			If s < 3 Then
 				' The stored wallpaper path is forwarded only if that file exists.
 				If FileExists(_webExt._selectedWallpapers(s)) Then
-					ForwardToShared(_webExt._selectedWallpapers(s))
+					ShellLinks.ShellLinkHelper.OpenFolderAndSelect(_webExt._selectedWallpapers(s))
 				End If
 			End If
 
 		Case Keys.F8
-			Call InvokeWebExtAction(_webExt)
+			Call _webExt.LoadWallpaperFiles()
 			Call PlayBeep()
 
 		Case Keys.F5 ' reload
@@ -53,7 +53,7 @@ Partial Friend Class MainForm
 			End If
 			Dim s As Integer = GetTabSelectedIndex(GetTabControl(Me))
 			If s < 3 Then
-				NavigateBrowser(_browsers(s), GetBrowserUrl(_browsers(s)))
+				_browsers(s).Navigate(_browsers(s).Url)
 			End If
 
 		Case Keys.F6
@@ -63,10 +63,10 @@ Partial Friend Class MainForm
 			End If
 
 		Case Keys.F4
-			Call OpenSettings(Me)
+			Call ToggleHideContext()
 
 		Case Keys.F11
-			Call ResetViewState(Me)
+			Call StoreWindowBounds()
 			' A window that is not maximized, including a minimized one, becomes maximized.
 			SetWindowState(Me, If(GetWindowState(Me) = FormWindowState.Maximized, FormWindowState.Normal, FormWindowState.Maximized))
 
@@ -98,31 +98,31 @@ Partial Friend Class MainForm
 			Case Keys.F1
 				SetIsInputKey(o, True)
 				If s < 3 Then
-					NavigateBrowser2(_browsers(s), _accountLabels(s))
+					_browsers(s).Navigate(_accountLabels(s))
 				ElseIf s = 3 Then
-					NavigateBrowser2(GetFourthWebBrowser(Me), _aboutUrl)
+					WebBrowserExt4.Navigate(_aboutUrl)
 				End If
 
 			Case Keys.F2
 				SetIsInputKey(o, True)
-				Call InvokeLoadAction(Me)
+				Call ApplyPageScript()
 
 			Case Keys.F3
 				If s < 3 Then
 					SetIsInputKey(o, True)
 					If FileExists(_webExt._selectedWallpapers(s)) Then
-						ForwardToShared(_webExt._selectedWallpapers(s))
+						ShellLinks.ShellLinkHelper.OpenFolderAndSelect(_webExt._selectedWallpapers(s))
 					End If
 				End If
 
 			Case Keys.F4
 				SetIsInputKey(o, True)
-				Call OpenSettings(Me)
+				Call ToggleHideContext()
 
 			Case Keys.F5
 				If s < 3 Then
 					SetIsInputKey(o, True)
-					NavigateBrowser(_browsers(s), GetBrowserUrl(_browsers(s)))
+					_browsers(s).Navigate(_browsers(s).Url)
 				End If
 
 			Case Keys.F6
@@ -132,12 +132,12 @@ Partial Friend Class MainForm
 
 			Case Keys.F8
 				SetIsInputKey(o, True)
-				Call InvokeWebExtAction(_webExt)
+				Call _webExt.LoadWallpaperFiles()
 				Call PlayBeep()
 
 			Case Keys.F11
 				SetIsInputKey(o, True)
-				Call ResetViewState(Me)
+				Call StoreWindowBounds()
 				SetWindowState(Me, If(GetWindowState(Me) = FormWindowState.Maximized, FormWindowState.Normal, FormWindowState.Maximized))
 
 			Case Keys.Escape

@@ -9,7 +9,7 @@ Partial Class MainForm
 
     Dim _checkBoxGroup5() As CheckBox
 
-    Private Sub GetWebOnlineData()
+    Private Sub ApplyWebOnlineSetting()
         Dim _Data As String
         Dim num As Integer
 
@@ -28,8 +28,8 @@ Partial Class MainForm
     Private Sub OnFormLoad2(sender As Object, e As EventArgs)
         Dim TabPageLast As Integer?
 
-        InvokeInitializeControls(Me)
-        InvokeApplyLayout(Me)
+        LoadSettings()
+        LoadSettingsStores()
 
         ' These three arrays are indexed by tab position (0 to 2), in step with _exitCodes, so
         ' their order must match the tab order.
@@ -37,11 +37,11 @@ Partial Class MainForm
         _browsers = New WebBrowserEvents() {Me.WebBrowserExt1, Me.WebBrowserExt2, Me.WebBrowserExt3}
         _accountEntries = New ListBox() {Me.ListBox1, Me.ListBox2, Me.ListBox3}
 
-        InvokeConfigureBrowser(Me)
-        InvokeConfigureListBoxes(Me)
-        InvokeConfigureTabs(Me)
-        InvokeConfigureButtons(Me)
-        InvokeConfigureRadioButtons(Me)
+        ApplyWebOnlineSetting()
+        LoadAccountList()
+        InitializeWebExtensions()
+        RestoreWindowLayout()
+        LoadSettingsControls()
 
         TabPageLast = ParseInteger(ResolveText(_settings, "Setting", "LastTab"))
 
@@ -62,8 +62,8 @@ Partial Class MainForm
     End Sub
 
     Private Sub OnFormClosing(sender As Object, e As FormClosingEventArgs)
-        InvokeLoadSettings(Me)
-        InvokeBindEvents(Me)
+        SaveAccountSortOrder()
+        SaveSettingsFiles()
     End Sub
 
     Private Sub RefreshPageLists(sender As Object, e As EventArgs)

@@ -23,9 +23,9 @@ Namespace AccountSwitcher.Forms
                 ' The choice is stored only when the international login value can be read;
                 ' otherwise the selection goes back to the CN button of the same tab.
                 If ReadRegistryValue(_globalRegistryKeys(midres), _lastStartFallback, Nothing) IsNot Nothing Then
-                    ' The choice is written before ApplyIndexChange runs for this tab.
+                    ' The choice is written before SaveGameSettings runs for this tab.
                     StoreTextValues(_accountSettings(midres), "Setting", "Local", "INT")
-                    ApplyIndexChange(Me, midres)
+                    SaveGameSettings(midres)
                 Else
                     ' The flag is raised only around the revert, so the CN handler skips it and
                     ' keeps the saved setting as it was.
@@ -52,7 +52,7 @@ Namespace AccountSwitcher.Forms
             If IsRadioChecked(_radioButtonGroup2(midres)) Then
                 If ReadRegistryValue(_localValues(midres), _chinaSdkId, Nothing) IsNot Nothing Then
                     StoreTextValues(_accountSettings(midres), "Setting", "Local", "CN")
-                    ApplyIndexChange(Me, midres)
+                    SaveGameSettings(midres)
                 Else
                     _isClosing = True
                     SetRadioChecked(_radioButtonGroup4(midres), True)
@@ -71,7 +71,7 @@ Namespace AccountSwitcher.Forms
             ' Index 0 holds the first, fourth and seventh checkboxes, one per tab, and the key
             ' name sets which option is applied.
             Static _checkBoxGroup2 As CheckBox() = New CheckBox() {GetFirstCheckBox(Me), GetFourthCheckBox(Me), GetSeventhCheckBox(Me)}
-            Call ApplyCheckBoxLabel(Me, _checkBoxGroup2(midres), "ExecWithAcc", midres)
+            Call SaveCheckBoxSetting(_checkBoxGroup2(midres), "ExecWithAcc", midres)
         End Sub
 
         Private Sub ExecuteWithTask(ByVal sender As Object, ByVal e As System.EventArgs)
@@ -81,7 +81,7 @@ Namespace AccountSwitcher.Forms
             Dim midres As Integer
             midres = GetTabSelectedIndex(GetTabControl(Me))
             Static _checkBoxGroup3 As CheckBox() = New CheckBox() {GetSecondCheckBox(Me), GetFifthCheckBox(Me), GetEighthCheckBox(Me)}
-            Call ApplyCheckBoxLabel(Me, _checkBoxGroup3(midres), "ExecWithTsk", midres)
+            Call SaveCheckBoxSetting(_checkBoxGroup3(midres), "ExecWithTsk", midres)
         End Sub
 
         Private Sub ExecuteWithClass(ByVal sender As Object, ByVal e As System.EventArgs)
@@ -91,7 +91,7 @@ Namespace AccountSwitcher.Forms
             Dim midres As Integer
             midres = GetTabSelectedIndex(GetTabControl(Me))
             Static _checkBoxGroup4 As CheckBox() = New CheckBox() {GetThirdCheckBox(Me), GetSixthCheckBox(Me), GetNinthCheckBox(Me)}
-            Call ApplyCheckBoxLabel(Me, _checkBoxGroup4(midres), "ExecWithCls", midres)
+            Call SaveCheckBoxSetting(_checkBoxGroup4(midres), "ExecWithCls", midres)
         End Sub
 
         Friend Shared Sub StartApplication()
@@ -302,10 +302,6 @@ Namespace AccountSwitcher.Forms
             Return CType(target, MainForm).ListBox3
         End Function
 
-        Friend Shared Function GetFourthWebBrowser(ByVal target As Object) As BrowserControls.WebBrowserEvents
-            Return CType(target, MainForm).WebBrowserExt4
-        End Function
-
         Friend Shared Function GetTabSelectedIndex(ByVal target As Object) As Integer
             Return CType(target, TabControl).SelectedIndex
         End Function
@@ -406,18 +402,6 @@ Namespace AccountSwitcher.Forms
             CType(target, PreviewKeyDownEventArgs).IsInputKey = value
         End Sub
 
-        Friend Shared Sub NavigateBrowser2(ByVal target As Object, ByVal url As String)
-            CType(target, WebBrowser).Navigate(url)
-        End Sub
-
-        Friend Shared Sub NavigateBrowser(ByVal target As Object, ByVal url As Uri)
-            CType(target, WebBrowser).Navigate(url)
-        End Sub
-
-        Friend Shared Function GetBrowserUrl(ByVal target As Object) As Uri
-            Return CType(target, WebBrowser).Url
-        End Function
-
         Friend Shared Function GetBrowserDocument(ByVal target As Object) As HtmlDocument
             Return CType(target, WebBrowser).Document
         End Function
@@ -470,14 +454,6 @@ Namespace AccountSwitcher.Forms
             CType(target, IniParsing.IniFile).StoreValue(section, key, value)
         End Sub
 
-        Friend Shared Sub StoreEntryPair(ByVal target As Object, ByVal section As String, ByVal key As String)
-            CType(target, IniParsing.IniFile).RemoveKey(section, key)
-        End Sub
-
-        Friend Shared Sub ApplyEntryValue(ByVal target As Object, ByVal line As String)
-            CType(target, IniParsing.IniFile).ParseLine(line)
-        End Sub
-
         Friend Shared Function ConvertIntToText(ByVal value As Integer) As String
             Return value.ToString()
         End Function
@@ -488,10 +464,6 @@ Namespace AccountSwitcher.Forms
                 Return value
             End If
             Return Nothing
-        End Function
-
-        Friend Shared Function ToDoubleValue(ByVal text As String) As Double
-            Return Val(text)
         End Function
 
         Friend Shared Function CompareStrings(ByVal first As String, ByVal second As String, ByVal ignoreCase As Boolean) As Integer
@@ -522,89 +494,12 @@ Namespace AccountSwitcher.Forms
             SendKeys.Send(keys)
         End Sub
 
-        Friend Shared Sub ForwardToShared(ByVal path As String)
-            ShellLinks.ShellLinkHelper.OpenFolderAndSelect(path)
-        End Sub
-
-        Friend Shared Sub InvokeInitializeControls(ByVal target As Object)
-            CType(target, MainForm).LoadSettings()
-        End Sub
-
-        Friend Shared Sub InvokeApplyLayout(ByVal target As Object)
-            CType(target, MainForm).LoadSettingsStores()
-        End Sub
-
-        Friend Shared Sub InvokeConfigureBrowser(ByVal target As Object)
-            CType(target, MainForm).GetWebOnlineData()
-        End Sub
-
-        Friend Shared Sub InvokeConfigureListBoxes(ByVal target As Object)
-            CType(target, MainForm).LoadAccountList()
-        End Sub
-
-        Friend Shared Sub InvokeConfigureTabs(ByVal target As Object)
-            CType(target, MainForm).InitializeWebExtensions()
-        End Sub
-
-        Friend Shared Sub InvokeConfigureButtons(ByVal target As Object)
-            CType(target, MainForm).RestoreWindowLayout()
-        End Sub
-
-        Friend Shared Sub InvokeConfigureRadioButtons(ByVal target As Object)
-            CType(target, MainForm).LoadSettingsControls()
-        End Sub
-
-        Friend Shared Sub InvokeLoadSettings(ByVal target As Object)
-            CType(target, MainForm).SaveAccountSortOrder()
-        End Sub
-
-        Friend Shared Sub InvokeBindEvents(ByVal target As Object)
-            CType(target, MainForm).ApplyPathSettings()
-        End Sub
-
-        Friend Shared Sub InvokeLoadAction(ByVal target As Object)
-            CType(target, MainForm).ApplyPageScript()
-        End Sub
-
-        Friend Shared Sub OpenSettings(ByVal target As Object)
-            CType(target, MainForm).ApplyHideContext()
-        End Sub
-
-        Friend Shared Sub ResetViewState(ByVal target As Object)
-            CType(target, MainForm).StoreWindowBounds()
-        End Sub
-
-        Friend Shared Sub RunCleanup(ByVal target As Object)
-            CType(target, MainForm).SaveWindowLayout()
-        End Sub
-
-        Friend Shared Sub InvokeWebExtAction(ByVal target As Object)
-            CType(target, TalriTra.WebExt).LoadWallpaperFiles()
-        End Sub
-
-        Friend Shared Sub AddEntry(ByVal target As Object, ByVal store As Object)
-            CType(target, MainForm).LogSettings(CType(store, IniParsing.IniFile))
-        End Sub
-
-        Friend Shared Sub AppendListEntries(ByVal target As Object, ByVal store As Object, ByVal list As Object)
-            CType(target, MainForm).PopulateAccountItems(CType(store, IniParsing.IniFile), CType(list, ListBox))
-        End Sub
-
-        Friend Shared Sub BindCheckBoxLabel(ByVal target As Object, ByVal box As Object, ByVal value As String)
-            CType(target, MainForm).ApplyCheckBoxSetting(CType(box, CheckBox), value)
-        End Sub
-
-        Friend Shared Sub ApplyCheckBoxLabel(ByVal target As Object, ByVal box As Object, ByVal key As String, ByVal index As Integer)
-            CType(target, MainForm).SaveCheckBoxSetting(CType(box, CheckBox), key, index)
-        End Sub
-
         ''' <summary>
-        ''' Writes the store of game index to its file, as ApplyPathSettings does on close.
+        ''' Writes the store of game index to its file, as SaveSettingsFiles does on close.
         ''' </summary>
-        Friend Shared Sub ApplyIndexChange(ByVal target As Object, ByVal index As Integer)
-            Dim form As MainForm = CType(target, MainForm)
-            Dim paths As String() = {form._defaultSettingsXml, form._accPathName, form._zenlessSettingsPath}
-            CType(form._accountSettings(index), IniParsing.IniFile).SaveToFile(paths(index), Nothing, True)
+        Private Sub SaveGameSettings(ByVal index As Integer)
+            Dim paths As String() = {_defaultSettingsXml, _accPathName, _zenlessSettingsPath}
+            CType(_accountSettings(index), IniParsing.IniFile).SaveToFile(paths(index), Nothing, True)
         End Sub
     End Class
 End Namespace

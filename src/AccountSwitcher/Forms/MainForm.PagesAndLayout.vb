@@ -4,7 +4,7 @@ Namespace AccountSwitcher.Forms
     Partial Friend Class MainForm
         Inherits Form
 
-        Private Sub ApplyHideContext()
+        Private Sub ToggleHideContext()
             Dim hideClass As String
             Dim contextText As String
             Dim index As Integer
@@ -110,7 +110,7 @@ Namespace AccountSwitcher.Forms
             End If
 
             ' This only adds the class and never removes it. Showing the section again is left to
-            ' ApplyHideContext.
+            ' ToggleHideContext.
             If contextValue <= 0 Then
                 Exit Sub
             End If
@@ -121,7 +121,7 @@ Namespace AccountSwitcher.Forms
             If FileExists(_settingsPath) Then
                 _settings = New IniParsing.IniFile(DirectCast(_settingsPath, String), Nothing, False)
             Else
-                RunCleanup(Me)
+                SaveWindowLayout()
             End If
         End Sub
 
@@ -183,7 +183,7 @@ Namespace AccountSwitcher.Forms
 
             ' Maximizing comes last, after the normal bounds are set, and only when PosF is 1.
             savedF = ParseInteger(ResolveText(_settings, "Setting", "PosF"))
-            If savedF.HasValue AndAlso savedF = ToDoubleValue("1") Then
+            If savedF.HasValue AndAlso savedF = 1 Then
                 SetWindowState(Me, FormWindowState.Maximized)
             End If
         End Sub
@@ -209,47 +209,43 @@ Namespace AccountSwitcher.Forms
         End Sub
 
         Private Sub OnFormResized(ByVal sender As Object, ByVal e As EventArgs)
-            ResetViewState(Me)
+            StoreWindowBounds()
         End Sub
 
         Private Sub OnFormShown(ByVal sender As Object, ByVal e As EventArgs)
-            ResetViewState(Me)
+            StoreWindowBounds()
         End Sub
 
         Private Sub LoadSettingsStores()
             ' Each store is read from its file when one exists. Otherwise it starts empty and is
-            ' handed to AddEntry.
+            ' handed to ApplyDefaultSettings.
             If FileExists(_defaultSettingsXml) Then
                 _extraObjectB = New IniParsing.IniFile(DirectCast(_defaultSettingsXml, String), Nothing, False)
             Else
                 _extraObjectB = New IniParsing.IniFile()
-                AddEntry(Me, _extraObjectB)
+                ApplyDefaultSettings(_extraObjectB)
             End If
 
             If FileExists(_accPathName) Then
                 _extraObjectC = New IniParsing.IniFile(DirectCast(_accPathName, String), Nothing, False)
             Else
                 _extraObjectC = New IniParsing.IniFile()
-                AddEntry(Me, _extraObjectC)
+                ApplyDefaultSettings(_extraObjectC)
             End If
 
             If FileExists(_zenlessSettingsPath) Then
                 _appSettings = New IniParsing.IniFile(DirectCast(_zenlessSettingsPath, String), Nothing, False)
             Else
                 _appSettings = New IniParsing.IniFile()
-                AddEntry(Me, _appSettings)
+                ApplyDefaultSettings(_appSettings)
             End If
         End Sub
 
-        Private Sub LogSettings(ByVal settings As IniParsing.IniFile)
-            Dim target As IniParsing.IniFile
-
-            target = settings
-            ApplyEntryValue(target, "[Setting] Local=INT")
-            ApplyEntryValue(target, "[Setting] ExecWithAcc=1")
-            ApplyEntryValue(target, "[Setting] ExecWithTsk=0")
-            ApplyEntryValue(target, "[Setting] ExecWithCls=0")
-            target = Nothing
+        Private Sub ApplyDefaultSettings(ByVal settings As IniParsing.IniFile)
+            settings.ParseLine("[Setting] Local=INT")
+            settings.ParseLine("[Setting] ExecWithAcc=1")
+            settings.ParseLine("[Setting] ExecWithTsk=0")
+            settings.ParseLine("[Setting] ExecWithCls=0")
         End Sub
 
     End Class
