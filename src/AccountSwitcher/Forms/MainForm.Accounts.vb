@@ -9,7 +9,7 @@ Partial Friend Class MainForm
     Private _extraObjectB As IniParsing.IniFile
     Private _extraObjectC As IniParsing.IniFile
     Private _appSettings As IniParsing.IniFile
-    Private _accountSettings As Object()
+    Private _accountSettings As IniParsing.IniFile()
 
     Private Sub LoadSettingsControls()
         Dim gamePathBoxes As TextBox() = {GetFirstTextBox(Me), GetSecondTextBox(Me), GetThirdTextBox(Me)}
@@ -114,7 +114,7 @@ Partial Friend Class MainForm
         'Declare new entry from ini file
         For i = 0 To 2
             ' Clear first so reloading does not duplicate entries.
-            DirectCast(_accountEntries(i), ListBox).Items.Clear()
+            _accountEntries(i).Items.Clear()
 
             sortOrder = ResolveText(_accountSettings(i), "Setting", "AccSort")
 
@@ -122,7 +122,7 @@ Partial Friend Class MainForm
                 sortList = New List(Of String)(ResolveText(_accountSettings(i), "Setting", "AccSort").Split(","c))
 
                 If sortList.Count > 0 Then
-                    FillSortedAccounts(DirectCast(_accountSettings(i), IniParsing.IniFile), DirectCast(_accountEntries(i), ListBox), sortList)
+                    FillSortedAccounts(_accountSettings(i), _accountEntries(i), sortList)
                 Else
                     'No sort index
                     PopulateAccountItems(_accountSettings(i), _accountEntries(i))
@@ -135,10 +135,10 @@ Partial Friend Class MainForm
             lastAccount = ResolveText(_accountSettings(i), "Setting", "AccLast")
 
             'Select the last used account
-            If lastAccount <> Nothing AndAlso DirectCast(_accountEntries(i), ListBox).Items.Contains(lastAccount) Then
-                DirectCast(_accountEntries(i), ListBox).SelectedItem = lastAccount
+            If lastAccount <> Nothing AndAlso _accountEntries(i).Items.Contains(lastAccount) Then
+                _accountEntries(i).SelectedItem = lastAccount
                 ' Keeps the selected position per region, -1 when none.
-                _exitCodes(i) = DirectCast(_accountEntries(i), ListBox).SelectedIndex
+                _exitCodes(i) = _accountEntries(i).SelectedIndex
             Else
                 StoreTextValues(_accountSettings(i), "Setting", "AccLast", "")
                 _exitCodes(i) = -1
@@ -170,12 +170,9 @@ Partial Friend Class MainForm
         'Catalog lefting values
         Dim remainingKeys = accountData.Keys.ToList
         'Remove values from hash index to list to avoid duplicate
-        Dim sortedName As String
         ' Names in AccSort that are not in Data are skipped, and a repeated name is added only
         ' once. Example: AccSort "b,a,x" with keys a, b, c gives b, a, c.
-        For Each sort In sortList
-
-            sortedName = sort
+        For Each sortedName In sortList
 
             If remainingKeys.Contains(sortedName) Then
                 remainingKeys.Remove(sortedName)
@@ -185,11 +182,9 @@ Partial Friend Class MainForm
         Next
 
         'Add the remains entry from ini file to list
-        Dim remainingName As String
         ' Keys not named in AccSort follow in dictionary order.
-        For Each remaining In remainingKeys
+        For Each remainingName In remainingKeys
 
-            remainingName = remaining
             accountList.Items.Add(remainingName)
 
         Next
@@ -217,7 +212,7 @@ Partial Friend Class MainForm
         For i = 0 To 2
             Dim sortList As New List(Of String)
 
-            For Each accountName In DirectCast(_accountEntries(i), ListBox).Items
+            For Each accountName In _accountEntries(i).Items
                 sortList.Add(accountName)
             Next
 
@@ -226,7 +221,7 @@ Partial Friend Class MainForm
                 ' would come back as separate names.
                 StoreTextValues(_accountSettings(i), "Setting", "AccSort", String.Join(",", sortList))
             Else
-                DirectCast(_accountSettings(i), IniParsing.IniFile).RemoveKey("Setting", "AccSort")
+                _accountSettings(i).RemoveKey("Setting", "AccSort")
             End If
         Next
     End Sub

@@ -3,7 +3,7 @@ Partial Friend Class MainForm
 	Inherits Form
 
 	Private _browsers As BrowserControls.WebBrowserEvents()
-	Private _accountEntries As Object()
+	Private _accountEntries As ListBox()
 	Private _webExt As TalriTra.WebExt
 
 	Private Sub HandleKeyDown(ByVal e As Object, ByVal o As KeyEventArgs)
@@ -156,7 +156,7 @@ Partial Friend Class MainForm
 				If s < 3 Then
 					' form fields in the page keep the key themselves
 					Dim tags As String() = {"INPUT", "TEXTAREA", "SELECT", "BUTTON"}
-					Dim tagName As String = DirectCast(GetElementTagName(GetActiveElement(GetBrowserDocument(_browsers(s)))), String)
+					Dim tagName As String = GetElementTagName(GetActiveElement(GetBrowserDocument(_browsers(s))))
 					' Enter goes to the account entry only when the page's focused element is not
 					' a form field.
 					If Not tags.Contains(tagName) Then
@@ -169,7 +169,7 @@ Partial Friend Class MainForm
 			Case Keys.Up, Keys.Down
 				If s < 3 Then
 					Dim tags As String() = {"INPUT", "TEXTAREA", "SELECT", "BUTTON"}
-					Dim tagName As String = DirectCast(GetElementTagName(GetActiveElement(GetBrowserDocument(_browsers(s)))), String)
+					Dim tagName As String = GetElementTagName(GetActiveElement(GetBrowserDocument(_browsers(s))))
 					' Arrow keys are moved to the account entry only when the page's focused
 					' element is not a form field.
 					If Not tags.Contains(tagName) Then

@@ -72,7 +72,7 @@ Partial Class MainForm
         page = TabControl1.SelectedIndex
         ' Only the first three tabs hold an account list, so the fourth tab gets no focus change.
         If page < 3 Then
-            CType(_accountEntries, Object())(page).Focus()
+            _accountEntries(page).Focus()
         End If
     End Sub
 
@@ -106,19 +106,19 @@ Partial Class MainForm
 
         ' The item whose index equals this tab's entry in _exitCodes is drawn bold in the
         ' highlight color.
-        If (e.Index = CType(_exitCodes, Integer())(i)) Then
+        If (e.Index = _exitCodes(i)) Then
             DrawFont = New System.Drawing.Font(DrawFont, FontStyle.Bold)
             color_back = Color.FromArgb(255, 10, 168)
         End If
 
-        If (CType(_accountEntries, Object())(i).Items.Count < 0) Then Exit Sub
+        If (_accountEntries(i).Items.Count < 0) Then Exit Sub
 
-        DrawText = CType(_accountEntries, Object())(i).Items(e.Index).ToString()
+        DrawText = _accountEntries(i).Items(e.Index).ToString()
 
         ' If the stored time is missing or unparsable, TryParse leaves Date.MinValue, so that date
         ' is shown.
         DrawTime = Nothing
-        DateTime.TryParse(ResolveText(CType(_accountSettings, Object())(i), "Time", DrawText), DrawTime)
+        DateTime.TryParse(ResolveText(_accountSettings(i), "Time", DrawText), DrawTime)
 
         ' The "g" format gives short date plus short time in the current culture.
         Using brush As New SolidBrush(color_back)
@@ -141,15 +141,15 @@ Partial Class MainForm
         If Not (e.Index > -1) Then Exit Sub
 
         ' Each of these handlers is tied to one list: index 0 here, 1 and 2 below.
-        If (e.Index = CType(_exitCodes, Integer())(0)) Then
+        If (e.Index = _exitCodes(0)) Then
             DrawFont = New System.Drawing.Font(DrawFont, FontStyle.Bold)
             color_back = Color.FromArgb(255, 10, 168)
         End If
 
-        DrawText = CType(_accountEntries, Object())(0).Items(e.Index).ToString()
+        DrawText = _accountEntries(0).Items(e.Index).ToString()
 
         DrawTime = Nothing
-        DateTime.TryParse(ResolveText(CType(_accountSettings, Object())(0), "Time", DrawText), DrawTime)
+        DateTime.TryParse(ResolveText(_accountSettings(0), "Time", DrawText), DrawTime)
 
         Using brush As New SolidBrush(color_back)
             e.Graphics.DrawString(DrawText & " = " & DrawTime.ToString("g"), DrawFont, brush, e.Bounds)
@@ -170,15 +170,15 @@ Partial Class MainForm
 
         If Not (e.Index > -1) Then Exit Sub
 
-        If (e.Index = CType(_exitCodes, Integer())(1)) Then
+        If (e.Index = _exitCodes(1)) Then
             DrawFont = New System.Drawing.Font(DrawFont, FontStyle.Bold)
             color_back = Color.FromArgb(255, 10, 168)
         End If
 
-        DrawText = CType(_accountEntries, Object())(1).Items(e.Index).ToString()
+        DrawText = _accountEntries(1).Items(e.Index).ToString()
 
         DrawTime = Nothing
-        DateTime.TryParse(ResolveText(CType(_accountSettings, Object())(1), "Time", DrawText), DrawTime)
+        DateTime.TryParse(ResolveText(_accountSettings(1), "Time", DrawText), DrawTime)
 
         Using brush As New SolidBrush(color_back)
             e.Graphics.DrawString(DrawText & " = " & DrawTime.ToString("g"), DrawFont, brush, e.Bounds)
@@ -199,15 +199,15 @@ Partial Class MainForm
 
         If Not (e.Index > -1) Then Exit Sub
 
-        If (e.Index = CType(_exitCodes, Integer())(2)) Then
+        If (e.Index = _exitCodes(2)) Then
             DrawFont = New System.Drawing.Font(DrawFont, FontStyle.Bold)
             color_back = Color.FromArgb(255, 10, 168)
         End If
 
-        DrawText = CType(_accountEntries, Object())(2).Items(e.Index).ToString()
+        DrawText = _accountEntries(2).Items(e.Index).ToString()
 
         DrawTime = Nothing
-        DateTime.TryParse(ResolveText(CType(_accountSettings, Object())(2), "Time", DrawText), DrawTime)
+        DateTime.TryParse(ResolveText(_accountSettings(2), "Time", DrawText), DrawTime)
 
         Using brush As New SolidBrush(color_back)
             e.Graphics.DrawString(DrawText & " = " & DrawTime.ToString("g"), DrawFont, brush, e.Bounds)

@@ -499,7 +499,7 @@ Namespace AccountSwitcher.Forms
         ''' </summary>
         Private Sub SaveGameSettings(ByVal index As Integer)
             Dim paths As String() = {_defaultSettingsXml, _accPathName, _zenlessSettingsPath}
-            CType(_accountSettings(index), IniParsing.IniFile).SaveToFile(paths(index), Nothing, True)
+            _accountSettings(index).SaveToFile(paths(index), Nothing, True)
         End Sub
     End Class
 End Namespace

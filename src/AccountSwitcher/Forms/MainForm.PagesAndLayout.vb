@@ -17,10 +17,10 @@ Namespace AccountSwitcher.Forms
             If index >= 3 Then
                 Exit Sub
             End If
-            If GetBrowserReadyState(CType(_browsers, Object())(index)) <> WebBrowserReadyState.Complete Then
+            If GetBrowserReadyState(_browsers(index)) <> WebBrowserReadyState.Complete Then
                 Exit Sub
             End If
-            mainElement = FindElementById(GetBrowserDocument(CType(_browsers, Object())(index)), "main")
+            mainElement = FindElementById(GetBrowserDocument(_browsers(index)), "main")
             If mainElement Is Nothing Then
                 Exit Sub
             End If
@@ -40,8 +40,8 @@ Namespace AccountSwitcher.Forms
             ' fails only beeps, and the loop goes on to the rest.
             For index = 0 To 2
                 Try
-                    If GetBrowserReadyState(CType(_browsers, Object())(index)) = WebBrowserReadyState.Complete Then
-                        WriteElementAttribute(FindElementById(GetBrowserDocument(CType(_browsers, Object())(index)), "main"), "className", hideClass)
+                    If GetBrowserReadyState(_browsers(index)) = WebBrowserReadyState.Complete Then
+                        WriteElementAttribute(FindElementById(GetBrowserDocument(_browsers(index)), "main"), "className", hideClass)
                     End If
                 Catch ex As Exception
                     PlayBeep()
@@ -56,10 +56,10 @@ Namespace AccountSwitcher.Forms
             If index < 3 Then
                 ' A page without the script, or a failing script, only beeps.
                 Try
-                    If GetBrowserReadyState(CType(_browsers, Object())(index)) <> WebBrowserReadyState.Complete Then
+                    If GetBrowserReadyState(_browsers(index)) <> WebBrowserReadyState.Complete Then
                         Exit Sub
                     End If
-                    RunDocumentScript(GetBrowserDocument(CType(_browsers, Object())(index)), "rndwp")
+                    RunDocumentScript(GetBrowserDocument(_browsers(index)), "rndwp")
                 Catch ex As Exception
                     PlayBeep()
                 End Try
@@ -119,7 +119,7 @@ Namespace AccountSwitcher.Forms
 
         Private Sub LoadSettings()
             If FileExists(_settingsPath) Then
-                _settings = New IniParsing.IniFile(DirectCast(_settingsPath, String), Nothing, False)
+                _settings = New IniParsing.IniFile(_settingsPath, Nothing, False)
             Else
                 SaveWindowLayout()
             End If
@@ -137,7 +137,7 @@ Namespace AccountSwitcher.Forms
             StoreTextValues(_settings, "Setting", "PosX", ConvertIntToText(GetControlTop(Me)))
             StoreTextValues(_settings, "Setting", "PosY", ConvertIntToText(GetControlLeft(Me)))
             StoreTextValues(_settings, "Setting", "LastTab", "0")
-            DirectCast(_settings, IniParsing.IniFile).SaveToFile(DirectCast(_settingsPath, String), Nothing, True)
+            _settings.SaveToFile(_settingsPath, Nothing, True)
         End Sub
 
         Private Sub RestoreWindowLayout()
@@ -220,21 +220,21 @@ Namespace AccountSwitcher.Forms
             ' Each store is read from its file when one exists. Otherwise it starts empty and is
             ' handed to ApplyDefaultSettings.
             If FileExists(_defaultSettingsXml) Then
-                _extraObjectB = New IniParsing.IniFile(DirectCast(_defaultSettingsXml, String), Nothing, False)
+                _extraObjectB = New IniParsing.IniFile(_defaultSettingsXml, Nothing, False)
             Else
                 _extraObjectB = New IniParsing.IniFile()
                 ApplyDefaultSettings(_extraObjectB)
             End If
 
             If FileExists(_accPathName) Then
-                _extraObjectC = New IniParsing.IniFile(DirectCast(_accPathName, String), Nothing, False)
+                _extraObjectC = New IniParsing.IniFile(_accPathName, Nothing, False)
             Else
                 _extraObjectC = New IniParsing.IniFile()
                 ApplyDefaultSettings(_extraObjectC)
             End If
 
             If FileExists(_zenlessSettingsPath) Then
-                _appSettings = New IniParsing.IniFile(DirectCast(_zenlessSettingsPath, String), Nothing, False)
+                _appSettings = New IniParsing.IniFile(_zenlessSettingsPath, Nothing, False)
             Else
                 _appSettings = New IniParsing.IniFile()
                 ApplyDefaultSettings(_appSettings)
