@@ -3,12 +3,10 @@ Option Compare Text
 Namespace AccountSwitcher.Forms
 Partial Friend Class MainForm
     Inherits Form
-
-    Private _appSettingsPath As String
     Private _settings As IniParsing.IniFile
-    Private _extraObjectB As IniParsing.IniFile
-    Private _extraObjectC As IniParsing.IniFile
-    Private _appSettings As IniParsing.IniFile
+    Private _genshinSettings As IniParsing.IniFile
+    Private _starRailSettings As IniParsing.IniFile
+    Private _zenlessSettings As IniParsing.IniFile
     Private _accountSettings As IniParsing.IniFile()
 
     Private Sub LoadSettingsControls()
@@ -114,7 +112,7 @@ Partial Friend Class MainForm
         'Declare new entry from ini file
         For i = 0 To 2
             ' Clear first so reloading does not duplicate entries.
-            _accountEntries(i).Items.Clear()
+            _accountLists(i).Items.Clear()
 
             sortOrder = ResolveText(_accountSettings(i), "Setting", "AccSort")
 
@@ -122,26 +120,26 @@ Partial Friend Class MainForm
                 sortList = New List(Of String)(ResolveText(_accountSettings(i), "Setting", "AccSort").Split(","c))
 
                 If sortList.Count > 0 Then
-                    FillSortedAccounts(_accountSettings(i), _accountEntries(i), sortList)
+                    FillSortedAccounts(_accountSettings(i), _accountLists(i), sortList)
                 Else
                     'No sort index
-                    PopulateAccountItems(_accountSettings(i), _accountEntries(i))
+                    PopulateAccountItems(_accountSettings(i), _accountLists(i))
                 End If
             Else
                 'No sort index
-                PopulateAccountItems(_accountSettings(i), _accountEntries(i))
+                PopulateAccountItems(_accountSettings(i), _accountLists(i))
             End If
 
             lastAccount = ResolveText(_accountSettings(i), "Setting", "AccLast")
 
             'Select the last used account
-            If lastAccount <> Nothing AndAlso _accountEntries(i).Items.Contains(lastAccount) Then
-                _accountEntries(i).SelectedItem = lastAccount
+            If lastAccount <> Nothing AndAlso _accountLists(i).Items.Contains(lastAccount) Then
+                _accountLists(i).SelectedItem = lastAccount
                 ' Keeps the selected position per region, -1 when none.
-                _exitCodes(i) = _accountEntries(i).SelectedIndex
+                _lastAccountIndexes(i) = _accountLists(i).SelectedIndex
             Else
                 StoreTextValues(_accountSettings(i), "Setting", "AccLast", "")
-                _exitCodes(i) = -1
+                _lastAccountIndexes(i) = -1
             End If
         Next
     End Sub
@@ -201,7 +199,7 @@ Partial Friend Class MainForm
             ' The scripting object is set before navigating, so it is already in place when the
             ' page loads.
             SetScriptingObject(_browsers(index), _webExt)
-            _browsers(index).Navigate(_accountLabels(index))
+            _browsers(index).Navigate(_pageUrls(index))
         Next
     End Sub
 
@@ -212,7 +210,7 @@ Partial Friend Class MainForm
         For i = 0 To 2
             Dim sortList As New List(Of String)
 
-            For Each accountName In _accountEntries(i).Items
+            For Each accountName In _accountLists(i).Items
                 sortList.Add(accountName)
             Next
 
@@ -229,11 +227,11 @@ Partial Friend Class MainForm
     Private Sub SaveSettingsFiles()
         _settings.SaveToFile(_settingsPath, Nothing, True)
 
-        _extraObjectB.SaveToFile(_defaultSettingsXml, Nothing, True)
+        _genshinSettings.SaveToFile(_genshinSettingsPath, Nothing, True)
 
-        _extraObjectC.SaveToFile(_accPathName, Nothing, True)
+        _starRailSettings.SaveToFile(_starRailSettingsPath, Nothing, True)
 
-        _appSettings.SaveToFile(_zenlessSettingsPath, Nothing, True)
+        _zenlessSettings.SaveToFile(_zenlessSettingsPath, Nothing, True)
     End Sub
 
 End Class

@@ -3,7 +3,7 @@ Partial Friend Class MainForm
 	Inherits Form
 
 	Private _browsers As BrowserControls.WebBrowserEvents()
-	Private _accountEntries As ListBox()
+	Private _accountLists As ListBox()
 	Private _webExt As TalriTra.WebExt
 
 	Private Sub HandleKeyDown(ByVal e As Object, ByVal o As KeyEventArgs)
@@ -20,7 +20,7 @@ Partial Friend Class MainForm
 			' Only tabs 0 to 2 index the per-account arrays. Tab 3 uses the fourth browser and the
 			' about address, and a higher index does nothing.
 			If s < 3 Then
-				_browsers(s).Navigate(_accountLabels(s))
+				_browsers(s).Navigate(_pageUrls(s))
 			ElseIf s = 3 Then
 				WebBrowserExt4.Navigate(_aboutUrl)
 			End If
@@ -59,7 +59,7 @@ Partial Friend Class MainForm
 		Case Keys.F6
 			Dim s As Integer = GetTabSelectedIndex(GetTabControl(Me))
 			If s < 3 Then
-				FocusControl(_accountEntries(s))
+				FocusControl(_accountLists(s))
 			End If
 
 		Case Keys.F4
@@ -98,7 +98,7 @@ Partial Friend Class MainForm
 			Case Keys.F1
 				SetIsInputKey(o, True)
 				If s < 3 Then
-					_browsers(s).Navigate(_accountLabels(s))
+					_browsers(s).Navigate(_pageUrls(s))
 				ElseIf s = 3 Then
 					WebBrowserExt4.Navigate(_aboutUrl)
 				End If
@@ -127,7 +127,7 @@ Partial Friend Class MainForm
 
 			Case Keys.F6
 				If s < 3 Then
-					FocusControl(_accountEntries(s))
+					FocusControl(_accountLists(s))
 				End If
 
 			Case Keys.F8
@@ -161,7 +161,7 @@ Partial Friend Class MainForm
 					' a form field.
 					If Not tags.Contains(tagName) Then
 						SetIsInputKey(o, True)
-						FocusControl(_accountEntries(s))
+						FocusControl(_accountLists(s))
 						SendKeystrokes("{ENTER}")
 					End If
 				End If
@@ -174,7 +174,7 @@ Partial Friend Class MainForm
 					' element is not a form field.
 					If Not tags.Contains(tagName) Then
 						SetIsInputKey(o, True)
-						FocusControl(_accountEntries(s))
+						FocusControl(_accountLists(s))
 						SendKeystrokes(If(GetPreviewKeyCode(o) = Keys.Up, "{UP}", "{DOWN}"))
 					End If
 				End If
@@ -186,13 +186,13 @@ Partial Friend Class MainForm
 		If GetPreviewCtrlPressed(o) And GetPreviewShiftPressed(o) And GetPreviewKeyCode(o) = Keys.Tab Then
 			SetIsInputKey(o, True)
 			If s < 3 Then
-				FocusControl(_accountEntries(s))
+				FocusControl(_accountLists(s))
 			End If
 			StepSelection(True)
 		ElseIf GetPreviewCtrlPressed(o) And GetPreviewKeyCode(o) = Keys.Tab Then
 			SetIsInputKey(o, True)
 			If s < 3 Then
-				FocusControl(_accountEntries(s))
+				FocusControl(_accountLists(s))
 			End If
 			StepSelection(False)
 		End If

@@ -6,9 +6,6 @@ Imports IniParsing
 Namespace AccountSwitcher.Forms
 Partial Class MainForm
     Inherits System.Windows.Forms.Form
-
-    Dim _checkBoxGroup5() As CheckBox
-
     Private Sub ApplyWebOnlineSetting()
         Dim _Data As String
         Dim num As Integer
@@ -19,7 +16,7 @@ Partial Class MainForm
         If ((Not Integer.TryParse(_Data, num))) Then Exit Sub
         If (num <= 0) Then Exit Sub
 
-        _accountLabels = New String() {"https://web.switcher.example/apps/mas/index.htm",
+        _pageUrls = New String() {"https://web.switcher.example/apps/mas/index.htm",
                     "https://web.switcher.example/apps/mas/sas.htm",
                     "https://web.switcher.example/apps/mas/zzz.htm"
                     }
@@ -31,11 +28,11 @@ Partial Class MainForm
         LoadSettings()
         LoadSettingsStores()
 
-        ' These three arrays are indexed by tab position (0 to 2), in step with _exitCodes, so
-        ' their order must match the tab order.
-        _accountSettings = New IniFile() {_extraObjectB, _extraObjectC, _appSettings}
+        ' These three arrays are indexed by tab position (0 to 2), in step with
+        ' _lastAccountIndexes, so their order must match the tab order.
+        _accountSettings = New IniFile() {_genshinSettings, _starRailSettings, _zenlessSettings}
         _browsers = New WebBrowserEvents() {Me.WebBrowserExt1, Me.WebBrowserExt2, Me.WebBrowserExt3}
-        _accountEntries = New ListBox() {Me.ListBox1, Me.ListBox2, Me.ListBox3}
+        _accountLists = New ListBox() {Me.ListBox1, Me.ListBox2, Me.ListBox3}
 
         ApplyWebOnlineSetting()
         LoadAccountList()
@@ -55,7 +52,7 @@ Partial Class MainForm
             End If
         End If
 
-        _isClosing = False
+        _ignoreEvents = False
         Me.Text = Me.Text & " v" & My.Application.Info.Version.ToString(3)
 
         WebBrowserExt4.Navigate(_aboutUrl)
@@ -72,7 +69,7 @@ Partial Class MainForm
         page = TabControl1.SelectedIndex
         ' Only the first three tabs hold an account list, so the fourth tab gets no focus change.
         If page < 3 Then
-            _accountEntries(page).Focus()
+            _accountLists(page).Focus()
         End If
     End Sub
 
@@ -104,16 +101,16 @@ Partial Class MainForm
         ' An index of -1 comes with an empty list; only the background is drawn then.
         If Not (e.Index > -1) Then Exit Sub
 
-        ' The item whose index equals this tab's entry in _exitCodes is drawn bold in the
-        ' highlight color.
-        If (e.Index = _exitCodes(i)) Then
+        ' The item whose index equals this tab's entry in _lastAccountIndexes is drawn bold in
+        ' the highlight color.
+        If (e.Index = _lastAccountIndexes(i)) Then
             DrawFont = New System.Drawing.Font(DrawFont, FontStyle.Bold)
             color_back = Color.FromArgb(255, 10, 168)
         End If
 
-        If (_accountEntries(i).Items.Count < 0) Then Exit Sub
+        If (_accountLists(i).Items.Count < 0) Then Exit Sub
 
-        DrawText = _accountEntries(i).Items(e.Index).ToString()
+        DrawText = _accountLists(i).Items(e.Index).ToString()
 
         ' If the stored time is missing or unparsable, TryParse leaves Date.MinValue, so that date
         ' is shown.
@@ -141,12 +138,12 @@ Partial Class MainForm
         If Not (e.Index > -1) Then Exit Sub
 
         ' Each of these handlers is tied to one list: index 0 here, 1 and 2 below.
-        If (e.Index = _exitCodes(0)) Then
+        If (e.Index = _lastAccountIndexes(0)) Then
             DrawFont = New System.Drawing.Font(DrawFont, FontStyle.Bold)
             color_back = Color.FromArgb(255, 10, 168)
         End If
 
-        DrawText = _accountEntries(0).Items(e.Index).ToString()
+        DrawText = _accountLists(0).Items(e.Index).ToString()
 
         DrawTime = Nothing
         DateTime.TryParse(ResolveText(_accountSettings(0), "Time", DrawText), DrawTime)
@@ -170,12 +167,12 @@ Partial Class MainForm
 
         If Not (e.Index > -1) Then Exit Sub
 
-        If (e.Index = _exitCodes(1)) Then
+        If (e.Index = _lastAccountIndexes(1)) Then
             DrawFont = New System.Drawing.Font(DrawFont, FontStyle.Bold)
             color_back = Color.FromArgb(255, 10, 168)
         End If
 
-        DrawText = _accountEntries(1).Items(e.Index).ToString()
+        DrawText = _accountLists(1).Items(e.Index).ToString()
 
         DrawTime = Nothing
         DateTime.TryParse(ResolveText(_accountSettings(1), "Time", DrawText), DrawTime)
@@ -199,12 +196,12 @@ Partial Class MainForm
 
         If Not (e.Index > -1) Then Exit Sub
 
-        If (e.Index = _exitCodes(2)) Then
+        If (e.Index = _lastAccountIndexes(2)) Then
             DrawFont = New System.Drawing.Font(DrawFont, FontStyle.Bold)
             color_back = Color.FromArgb(255, 10, 168)
         End If
 
-        DrawText = _accountEntries(2).Items(e.Index).ToString()
+        DrawText = _accountLists(2).Items(e.Index).ToString()
 
         DrawTime = Nothing
         DateTime.TryParse(ResolveText(_accountSettings(2), "Time", DrawText), DrawTime)

@@ -5,7 +5,7 @@ Namespace AccountSwitcher.Forms
         Private Sub ApplyIntLocale(ByVal sender As Object, ByVal e As System.EventArgs)
             ' Handlers return at once while this flag is set, so a programmatic radio change made
             ' below does not run the other handler's check and store again.
-            If _isClosing Then
+            If _ignoreEvents Then
                 Exit Sub
             End If
             Dim midres As Integer
@@ -22,16 +22,16 @@ Namespace AccountSwitcher.Forms
             If IsRadioChecked(_radioButtonGroup1(midres)) Then
                 ' The choice is stored only when the international login value can be read;
                 ' otherwise the selection goes back to the CN button of the same tab.
-                If ReadRegistryValue(_globalRegistryKeys(midres), _lastStartFallback, Nothing) IsNot Nothing Then
+                If ReadRegistryValue(_globalRegistryKeys(midres), _globalSdkId, Nothing) IsNot Nothing Then
                     ' The choice is written before SaveGameSettings runs for this tab.
                     StoreTextValues(_accountSettings(midres), "Setting", "Local", "INT")
                     SaveGameSettings(midres)
                 Else
                     ' The flag is raised only around the revert, so the CN handler skips it and
                     ' keeps the saved setting as it was.
-                    _isClosing = True
+                    _ignoreEvents = True
                     SetRadioChecked(_radioButtonGroup3(midres), True)
-                    _isClosing = False
+                    _ignoreEvents = False
                     ' The message asks the user to run and log into the game once, or to start
                     ' this tool as administrator.
                     ShowMessageBox("无法读取到游戏账户数据，请运行并登录一次游戏后再执行此程序！" & vbCrLf & "或者尝试以管理员权限运行此程序！", MsgBoxStyle.Exclamation, Nothing)
@@ -40,7 +40,7 @@ Namespace AccountSwitcher.Forms
         End Sub
 
         Private Sub ApplyCnLocale(ByVal sender As Object, ByVal e As System.EventArgs)
-            If _isClosing Then
+            If _ignoreEvents Then
                 Exit Sub
             End If
             Dim midres As Integer
@@ -50,20 +50,20 @@ Namespace AccountSwitcher.Forms
             Static _radioButtonGroup2 As RadioButton() = New RadioButton() {GetSecondRadioButton(Me), GetFourthRadioButton(Me), GetSixthRadioButton(Me)}
             Static _radioButtonGroup4 As RadioButton() = New RadioButton() {GetFirstRadioButton(Me), GetThirdRadioButton(Me), GetFifthRadioButton(Me)}
             If IsRadioChecked(_radioButtonGroup2(midres)) Then
-                If ReadRegistryValue(_localValues(midres), _chinaSdkId, Nothing) IsNot Nothing Then
+                If ReadRegistryValue(_chinaRegistryKeys(midres), _chinaSdkId, Nothing) IsNot Nothing Then
                     StoreTextValues(_accountSettings(midres), "Setting", "Local", "CN")
                     SaveGameSettings(midres)
                 Else
-                    _isClosing = True
+                    _ignoreEvents = True
                     SetRadioChecked(_radioButtonGroup4(midres), True)
-                    _isClosing = False
+                    _ignoreEvents = False
                     ShowMessageBox("无法读取到游戏账户数据，请运行并登录一次游戏后再执行此程序！" & vbCrLf & "或者尝试以管理员权限运行此程序！", MsgBoxStyle.Exclamation, Nothing)
                 End If
             End If
         End Sub
 
         Private Sub ExecuteWithAccount(ByVal sender As Object, ByVal e As System.EventArgs)
-            If _isClosing Then
+            If _ignoreEvents Then
                 Exit Sub
             End If
             Dim midres As Integer
@@ -75,7 +75,7 @@ Namespace AccountSwitcher.Forms
         End Sub
 
         Private Sub ExecuteWithTask(ByVal sender As Object, ByVal e As System.EventArgs)
-            If _isClosing Then
+            If _ignoreEvents Then
                 Exit Sub
             End If
             Dim midres As Integer
@@ -85,7 +85,7 @@ Namespace AccountSwitcher.Forms
         End Sub
 
         Private Sub ExecuteWithClass(ByVal sender As Object, ByVal e As System.EventArgs)
-            If _isClosing Then
+            If _ignoreEvents Then
                 Exit Sub
             End If
             Dim midres As Integer
@@ -498,7 +498,7 @@ Namespace AccountSwitcher.Forms
         ''' Writes the store of game index to its file, as SaveSettingsFiles does on close.
         ''' </summary>
         Private Sub SaveGameSettings(ByVal index As Integer)
-            Dim paths As String() = {_defaultSettingsXml, _accPathName, _zenlessSettingsPath}
+            Dim paths As String() = {_genshinSettingsPath, _starRailSettingsPath, _zenlessSettingsPath}
             _accountSettings(index).SaveToFile(paths(index), Nothing, True)
         End Sub
     End Class

@@ -189,9 +189,9 @@ Namespace AccountSwitcher.Forms
         End Sub
 
         Private Sub StoreWindowBounds()
-            ' During closing the window may already be changing state, so its bounds are not
-            ' recorded.
-            If _isClosing Then
+            ' Until the load has finished, the window is still being placed from the settings, so
+            ' its bounds are not recorded.
+            If _ignoreEvents Then
                 Exit Sub
             End If
 
@@ -219,25 +219,25 @@ Namespace AccountSwitcher.Forms
         Private Sub LoadSettingsStores()
             ' Each store is read from its file when one exists. Otherwise it starts empty and is
             ' handed to ApplyDefaultSettings.
-            If FileExists(_defaultSettingsXml) Then
-                _extraObjectB = New IniParsing.IniFile(_defaultSettingsXml, Nothing, False)
+            If FileExists(_genshinSettingsPath) Then
+                _genshinSettings = New IniParsing.IniFile(_genshinSettingsPath, Nothing, False)
             Else
-                _extraObjectB = New IniParsing.IniFile()
-                ApplyDefaultSettings(_extraObjectB)
+                _genshinSettings = New IniParsing.IniFile()
+                ApplyDefaultSettings(_genshinSettings)
             End If
 
-            If FileExists(_accPathName) Then
-                _extraObjectC = New IniParsing.IniFile(_accPathName, Nothing, False)
+            If FileExists(_starRailSettingsPath) Then
+                _starRailSettings = New IniParsing.IniFile(_starRailSettingsPath, Nothing, False)
             Else
-                _extraObjectC = New IniParsing.IniFile()
-                ApplyDefaultSettings(_extraObjectC)
+                _starRailSettings = New IniParsing.IniFile()
+                ApplyDefaultSettings(_starRailSettings)
             End If
 
             If FileExists(_zenlessSettingsPath) Then
-                _appSettings = New IniParsing.IniFile(_zenlessSettingsPath, Nothing, False)
+                _zenlessSettings = New IniParsing.IniFile(_zenlessSettingsPath, Nothing, False)
             Else
-                _appSettings = New IniParsing.IniFile()
-                ApplyDefaultSettings(_appSettings)
+                _zenlessSettings = New IniParsing.IniFile()
+                ApplyDefaultSettings(_zenlessSettings)
             End If
         End Sub
 

@@ -53,11 +53,11 @@ Partial Class MainForm
     Friend WithEvents WebBrowserExt4 As BrowserControls.WebBrowserEvents
 
     Private _aboutUrl As String = "https://about.example/about/?app=mas"
-    Private _accountLabels As String() = New String() {CombinePaths(GetStartupPath(), "html\index.htm"), CombinePaths(GetStartupPath(), "html\sas.htm"), CombinePaths(GetStartupPath(), "html\zzz.htm")}
-    Private _isClosing As Boolean = True
+    Private _pageUrls As String() = New String() {CombinePaths(GetStartupPath(), "html\index.htm"), CombinePaths(GetStartupPath(), "html\sas.htm"), CombinePaths(GetStartupPath(), "html\zzz.htm")}
+    Private _ignoreEvents As Boolean = True
     Private _settingsPath As String = CombinePaths(GetStartupPath(), "setting.ini")
-    Private _defaultSettingsXml As String = CombinePaths(GetStartupPath(), "setting-gs.ini")
-    Private _accPathName As String = CombinePaths(GetStartupPath(), "setting-hs.ini")
+    Private _genshinSettingsPath As String = CombinePaths(GetStartupPath(), "setting-gs.ini")
+    Private _starRailSettingsPath As String = CombinePaths(GetStartupPath(), "setting-hs.ini")
     Private _zenlessSettingsPath As String = CombinePaths(GetStartupPath(), "setting-zz.ini")
     Private _genshinRegistryKey As String = "HKEY_CURRENT_USER\SOFTWARE\lanraRa\Genshin Impact"
     Private _genshinLanraraRegistryKey As String = "HKEY_CURRENT_USER\SOFTWARE\lanraRa\原神"
@@ -65,18 +65,18 @@ Partial Class MainForm
     Private _starRailLanraraRegistryKey As String = "HKEY_CURRENT_USER\SOFTWARE\lanraRa\崩坏：星穹铁道"
     Private _zenlessRegistryKey As String = "HKEY_CURRENT_USER\SOFTWARE\lanraRa\ZenlessZoneZero"
     Private _zenlessLanraraRegistryKey As String = "HKEY_CURRENT_USER\SOFTWARE\lanraRa\绝区零"
-    Private _lastStartFallback As String = "MIHOYOSDK_ADL_PROD_OVERSEA_h1158948810"
+    Private _globalSdkId As String = "MIHOYOSDK_ADL_PROD_OVERSEA_h1158948810"
     Private _chinaSdkId As String = "MIHOYOSDK_ADL_PROD_CN_h3123967166"
     ''' <summary>
     ''' Instance field initializers run in declaration order, so this array must stay below the six
     ''' key fields it reads. If it is moved above them, it would capture Nothing. The same applies
-    ''' to _localValues and _dataEntries.
+    ''' to _chinaRegistryKeys and _processNames.
     ''' </summary>
     Private _globalRegistryKeys As String() = New String() {_genshinRegistryKey, _starRailRegistryKey, _zenlessRegistryKey}
     ''' <summary>
     ''' These keys pair with _globalRegistryKeys by position, so each game has two registry keys.
     ''' </summary>
-    Private _localValues As String() = New String() {_genshinLanraraRegistryKey, _starRailLanraraRegistryKey, _zenlessLanraraRegistryKey}
+    Private _chinaRegistryKeys As String() = New String() {_genshinLanraraRegistryKey, _starRailLanraraRegistryKey, _zenlessLanraraRegistryKey}
     Private _genshinProcessNames As String() = New String() {"GenshinImpact", "YuanShen"}
     ''' <summary>
     ''' Each game always has exactly two process names. Where both names are equal, the second slot
@@ -86,14 +86,14 @@ Partial Class MainForm
     Private _zenlessProcessNames As String() = New String() {"ZenlessZoneZero", "ZenlessZoneZero"}
     ''' <summary>
     ''' Every per-game array here holds three entries in the same order: Genshin, Star Rail,
-    ''' Zenless. The pages in _accountLabels and the slots in _exitCodes follow that count. Adding a
-    ''' game means extending all of them together.
+    ''' Zenless. The pages in _pageUrls and the slots in _lastAccountIndexes follow that count.
+    ''' Adding a game means extending all of them together.
     ''' </summary>
-    Private _dataEntries As String()() = New String()() {_genshinProcessNames, _starRailProcessNames, _zenlessProcessNames}
+    Private _processNames As String()() = New String()() {_genshinProcessNames, _starRailProcessNames, _zenlessProcessNames}
     ''' <summary>
-    ''' One slot per game, each starting at -1.
+    ''' The list index of each game's last used account, -1 while there is none.
     ''' </summary>
-    Private _exitCodes As Integer() = New Integer() {-1, -1, -1}
+    Private _lastAccountIndexes As Integer() = New Integer() {-1, -1, -1}
 
     ''' <summary>
     ''' InitializeComponent creates the controls declared above, so no control can be used before
