@@ -115,8 +115,8 @@ Partial Class MainForm
         '
         Me.TabPage3.Text = "ZenlessZoneZero"
         Me.ArrangeGameTab(Me.TabPage3, Me.ListBox3, Me.WebBrowserExt3, Me.Label6, Me.TextBox3, Me.GroupBox6, Me.RadioButton5, Me.RadioButton6, New CheckBox() {Me.CheckBox7, Me.CheckBox8, Me.CheckBox9}, New Button() {Me.Button17, Me.Button18, Me.Button19, Me.Button20, Me.Button21, Me.Button22, Me.Button23, Me.Button24})
-        AddHandler Me.ListBox1.DrawItem, AddressOf Me.DrawPageTimeItem
-        AddHandler Me.ListBox2.DrawItem, AddressOf Me.DrawBrowserItem
+        AddHandler Me.ListBox1.DrawItem, AddressOf Me.DrawGenshinItem
+        AddHandler Me.ListBox2.DrawItem, AddressOf Me.DrawStarRailItem
         '
         'TabPage4
         '
@@ -127,7 +127,7 @@ Partial Class MainForm
         '
         Me.WebBrowserExt4.Dock = System.Windows.Forms.DockStyle.Fill
         Me.WebBrowserExt4.Name = "WebBrowserExt4"
-        AddHandler Me.WebBrowserExt4.NewWindow, AddressOf Me.OnNavigatedHandler
+        AddHandler Me.WebBrowserExt4.NewWindow, AddressOf Me.OnNewWindowHandler
         AddHandler Me.WebBrowserExt4.PreviewKeyDown, AddressOf Me.HandlePreviewKeyDown
         '
         'MainForm
@@ -138,11 +138,11 @@ Partial Class MainForm
         Me.Name = "MainForm"
         Me.Text = "AccountSwitcher"
         AddHandler Me.TabControl1.SelectedIndexChanged, AddressOf Me.SaveLastTab
-        AddHandler Me.TabControl1.SelectedIndexChanged, AddressOf Me.RefreshPageLists
-        AddLoadHandler(Me, New EventHandler(AddressOf Me.OnFormLoad2))
-        AddFormClosingHandler(Me, New FormClosingEventHandler(AddressOf Me.OnFormClosing))
+        AddHandler Me.TabControl1.SelectedIndexChanged, AddressOf Me.FocusAccountList
+        AddLoadHandler(Me, New EventHandler(AddressOf Me.OnFormLoad))
+        AddFormClosingHandler(Me, New FormClosingEventHandler(AddressOf Me.SaveOnFormClosing))
         AddKeyDownHandler(Me, New KeyEventHandler(AddressOf Me.HandleKeyDown))
-        AddActivatedHandler(Me, New EventHandler(AddressOf Me.RefreshPageLists))
+        AddActivatedHandler(Me, New EventHandler(AddressOf Me.FocusAccountList))
         AddMoveHandler(Me, New EventHandler(AddressOf Me.OnFormResized))
         AddResizeEndHandler(Me, New EventHandler(AddressOf Me.OnFormResized))
         AddHandler Me.Shown, AddressOf Me.OnFormShown
@@ -157,7 +157,7 @@ Partial Class MainForm
     ''' </summary>
     Private Sub ArrangeGameTab(ByVal page As TabPage, ByVal list As ListBox, ByVal browser As BrowserControls.WebBrowserEvents, ByVal label As Label, ByVal pathBox As TextBox, ByVal group As GroupBox, ByVal intRadio As RadioButton, ByVal cnRadio As RadioButton, ByVal boxes As CheckBox(), ByVal buttons As Button())
         Dim boxTexts As String() = {"ExecWithAcc", "ExecWithTsk", "ExecWithCls"}
-        Dim boxHandlers As EventHandler() = {AddressOf Me.ExecuteWithAccount, AddressOf Me.ExecuteWithTask, AddressOf Me.ExecuteWithClass}
+        Dim boxHandlers As EventHandler() = {AddressOf Me.ExecuteWithAccount, AddressOf Me.ExecuteWithTask, AddressOf Me.ExecuteWithClose}
         Dim buttonKeys As Keys() = {Keys.F1, Keys.F2, Keys.F3, Keys.F4, Keys.F5, Keys.F6, Keys.F8, Keys.F11}
 
         page.Size = New System.Drawing.Size(684, 595)
@@ -168,7 +168,7 @@ Partial Class MainForm
         browser.Anchor = AnchorStyles.Top Or AnchorStyles.Bottom Or AnchorStyles.Left Or AnchorStyles.Right
         browser.Location = New System.Drawing.Point(212, 6)
         browser.Size = New System.Drawing.Size(466, 446)
-        AddHandler browser.NewWindow, AddressOf Me.OnNavigatedHandler
+        AddHandler browser.NewWindow, AddressOf Me.OnNewWindowHandler
         AddHandler browser.PreviewKeyDown, AddressOf Me.HandlePreviewKeyDown
         AddHandler browser.DocumentCompleted, AddressOf Me.OnDocumentCompleted
         label.AutoSize = True

@@ -7,13 +7,13 @@ Namespace AccountSwitcher.Forms
 Partial Class MainForm
     Inherits System.Windows.Forms.Form
     Private Sub ApplyWebOnlineSetting()
-        Dim _Data As String
+        Dim webOnline As String
         Dim num As Integer
 
-        _Data = ResolveText(_settings, "Setting", "WebOnline")
+        webOnline = ResolveText(_settings, "Setting", "WebOnline")
         ' The web pages are set up only when WebOnline is present, numeric and positive.
-        If (_Data = Nothing) Then Exit Sub
-        If ((Not Integer.TryParse(_Data, num))) Then Exit Sub
+        If (webOnline = Nothing) Then Exit Sub
+        If ((Not Integer.TryParse(webOnline, num))) Then Exit Sub
         If (num <= 0) Then Exit Sub
 
         _pageUrls = New String() {"https://web.switcher.example/apps/mas/index.htm",
@@ -22,8 +22,8 @@ Partial Class MainForm
                     }
     End Sub
 
-    Private Sub OnFormLoad2(sender As Object, e As EventArgs)
-        Dim TabPageLast As Integer?
+    Private Sub OnFormLoad(sender As Object, e As EventArgs)
+        Dim lastTab As Integer?
 
         LoadSettings()
         LoadSettingsStores()
@@ -40,14 +40,14 @@ Partial Class MainForm
         RestoreWindowLayout()
         LoadSettingsControls()
 
-        TabPageLast = ParseInteger(ResolveText(_settings, "Setting", "LastTab"))
+        lastTab = ParseInteger(ResolveText(_settings, "Setting", "LastTab"))
 
-        If (TabPageLast.HasValue) Then
+        If (lastTab.HasValue) Then
             ' Only indexes 0 to 3 are applied, matching the four tabs; anything else keeps the
             ' designer's tab.
-            If (TabPageLast.Value < 4) Then
-                If (TabPageLast.Value >= 0) Then
-                    Me.TabControl1.SelectedIndex = TabPageLast.Value
+            If (lastTab.Value < 4) Then
+                If (lastTab.Value >= 0) Then
+                    Me.TabControl1.SelectedIndex = lastTab.Value
                 End If
             End If
         End If
@@ -58,12 +58,12 @@ Partial Class MainForm
         WebBrowserExt4.Navigate(_aboutUrl)
     End Sub
 
-    Private Sub OnFormClosing(sender As Object, e As FormClosingEventArgs)
+    Private Sub SaveOnFormClosing(sender As Object, e As FormClosingEventArgs)
         SaveAccountSortOrder()
         SaveSettingsFiles()
     End Sub
 
-    Private Sub RefreshPageLists(sender As Object, e As EventArgs)
+    Private Sub FocusAccountList(sender As Object, e As EventArgs)
         Dim page As Integer
 
         page = TabControl1.SelectedIndex
@@ -85,10 +85,10 @@ Partial Class MainForm
         End Get
     End Property
 
-    Private Sub DrawPageItem(sender As Object, e As DrawItemEventArgs)
+    Private Sub DrawSelectedTabItem(sender As Object, e As DrawItemEventArgs)
         Dim DrawText As String
         Dim DrawTime As Date
-        Dim color_back As Color
+        Dim textColor As Color
         Dim DrawFont As System.Drawing.Font
         Dim i As Integer
 
@@ -96,7 +96,7 @@ Partial Class MainForm
         ' The list is chosen from the selected tab, not from sender.
         i = TabControl1.SelectedIndex
         DrawFont = e.Font
-        color_back = e.ForeColor
+        textColor = e.ForeColor
 
         ' An index of -1 comes with an empty list; only the background is drawn then.
         If Not (e.Index > -1) Then Exit Sub
@@ -105,7 +105,7 @@ Partial Class MainForm
         ' the highlight color.
         If (e.Index = _lastAccountIndexes(i)) Then
             DrawFont = New System.Drawing.Font(DrawFont, FontStyle.Bold)
-            color_back = Color.FromArgb(255, 10, 168)
+            textColor = Color.FromArgb(255, 10, 168)
         End If
 
         If (_accountLists(i).Items.Count < 0) Then Exit Sub
@@ -118,29 +118,29 @@ Partial Class MainForm
         DateTime.TryParse(ResolveText(_accountSettings(i), "Time", DrawText), DrawTime)
 
         ' The "g" format gives short date plus short time in the current culture.
-        Using brush As New SolidBrush(color_back)
+        Using brush As New SolidBrush(textColor)
             e.Graphics.DrawString(DrawText & " = " & DrawTime.ToString("g"), DrawFont, brush, e.Bounds)
         End Using
         If DrawFont IsNot e.Font Then DrawFont.Dispose()
         e.DrawFocusRectangle()
     End Sub
 
-    Private Sub DrawPageTimeItem(sender As Object, e As DrawItemEventArgs)
+    Private Sub DrawGenshinItem(sender As Object, e As DrawItemEventArgs)
         Dim DrawText As String
         Dim DrawTime As Date
-        Dim color_back As Color
+        Dim textColor As Color
         Dim DrawFont As System.Drawing.Font
 
         e.DrawBackground()
         DrawFont = e.Font
-        color_back = e.ForeColor
+        textColor = e.ForeColor
 
         If Not (e.Index > -1) Then Exit Sub
 
         ' Each of these handlers is tied to one list: index 0 here, 1 and 2 below.
         If (e.Index = _lastAccountIndexes(0)) Then
             DrawFont = New System.Drawing.Font(DrawFont, FontStyle.Bold)
-            color_back = Color.FromArgb(255, 10, 168)
+            textColor = Color.FromArgb(255, 10, 168)
         End If
 
         DrawText = _accountLists(0).Items(e.Index).ToString()
@@ -148,28 +148,28 @@ Partial Class MainForm
         DrawTime = Nothing
         DateTime.TryParse(ResolveText(_accountSettings(0), "Time", DrawText), DrawTime)
 
-        Using brush As New SolidBrush(color_back)
+        Using brush As New SolidBrush(textColor)
             e.Graphics.DrawString(DrawText & " = " & DrawTime.ToString("g"), DrawFont, brush, e.Bounds)
         End Using
         If DrawFont IsNot e.Font Then DrawFont.Dispose()
         e.DrawFocusRectangle()
     End Sub
 
-    Private Sub DrawBrowserItem(sender As Object, e As DrawItemEventArgs)
+    Private Sub DrawStarRailItem(sender As Object, e As DrawItemEventArgs)
         Dim DrawText As String
         Dim DrawTime As Date
-        Dim color_back As Color
+        Dim textColor As Color
         Dim DrawFont As System.Drawing.Font
 
         e.DrawBackground()
         DrawFont = e.Font
-        color_back = e.ForeColor
+        textColor = e.ForeColor
 
         If Not (e.Index > -1) Then Exit Sub
 
         If (e.Index = _lastAccountIndexes(1)) Then
             DrawFont = New System.Drawing.Font(DrawFont, FontStyle.Bold)
-            color_back = Color.FromArgb(255, 10, 168)
+            textColor = Color.FromArgb(255, 10, 168)
         End If
 
         DrawText = _accountLists(1).Items(e.Index).ToString()
@@ -177,28 +177,28 @@ Partial Class MainForm
         DrawTime = Nothing
         DateTime.TryParse(ResolveText(_accountSettings(1), "Time", DrawText), DrawTime)
 
-        Using brush As New SolidBrush(color_back)
+        Using brush As New SolidBrush(textColor)
             e.Graphics.DrawString(DrawText & " = " & DrawTime.ToString("g"), DrawFont, brush, e.Bounds)
         End Using
         If DrawFont IsNot e.Font Then DrawFont.Dispose()
         e.DrawFocusRectangle()
     End Sub
 
-    Private Sub DrawHistoryItem(sender As Object, e As DrawItemEventArgs) Handles ListBox3.DrawItem
+    Private Sub DrawZenlessItem(sender As Object, e As DrawItemEventArgs) Handles ListBox3.DrawItem
         Dim DrawText As String
         Dim DrawTime As Date
-        Dim color_back As Color
+        Dim textColor As Color
         Dim DrawFont As System.Drawing.Font
 
         e.DrawBackground()
         DrawFont = e.Font
-        color_back = e.ForeColor
+        textColor = e.ForeColor
 
         If Not (e.Index > -1) Then Exit Sub
 
         If (e.Index = _lastAccountIndexes(2)) Then
             DrawFont = New System.Drawing.Font(DrawFont, FontStyle.Bold)
-            color_back = Color.FromArgb(255, 10, 168)
+            textColor = Color.FromArgb(255, 10, 168)
         End If
 
         DrawText = _accountLists(2).Items(e.Index).ToString()
@@ -206,7 +206,7 @@ Partial Class MainForm
         DrawTime = Nothing
         DateTime.TryParse(ResolveText(_accountSettings(2), "Time", DrawText), DrawTime)
 
-        Using brush As New SolidBrush(color_back)
+        Using brush As New SolidBrush(textColor)
             e.Graphics.DrawString(DrawText & " = " & DrawTime.ToString("g"), DrawFont, brush, e.Bounds)
         End Using
         If DrawFont IsNot e.Font Then DrawFont.Dispose()

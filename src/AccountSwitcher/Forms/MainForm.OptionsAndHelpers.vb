@@ -8,29 +8,29 @@ Namespace AccountSwitcher.Forms
             If _ignoreEvents Then
                 Exit Sub
             End If
-            Dim midres As Integer
+            Dim tab As Integer
             ' The tab index picks that tab's controls from three-element arrays, so it must be 0,
             ' 1 or 2; a fourth tab would go past the end of every array here.
-            midres = GetTabSelectedIndex(GetTabControl(Me))
+            tab = GetTabSelectedIndex(GetTabControl(Me))
             ' Static arrays are built once per form on the first call, so the controls are read
-            ' then and not again. Index 0 holds the first, third and fifth radio buttons (one per
-            ' tab) for the international server, and group 3 holds the matching CN buttons.
-            Static _radioButtonGroup1 As RadioButton() = New RadioButton() {GetFirstRadioButton(Me), GetThirdRadioButton(Me), GetFifthRadioButton(Me)}
-            Static _radioButtonGroup3 As RadioButton() = New RadioButton() {GetSecondRadioButton(Me), GetFourthRadioButton(Me), GetSixthRadioButton(Me)}
+            ' then and not again. intRadios holds the first, third and fifth radio buttons (one per
+            ' tab) for the international server, and cnRadios holds the matching CN buttons.
+            Static intRadios As RadioButton() = New RadioButton() {GetFirstRadioButton(Me), GetThirdRadioButton(Me), GetFifthRadioButton(Me)}
+            Static cnRadios As RadioButton() = New RadioButton() {GetSecondRadioButton(Me), GetFourthRadioButton(Me), GetSixthRadioButton(Me)}
             ' The checked-state event fires both for the button being cleared and the one being
             ' set; only the newly checked INT button goes on.
-            If IsRadioChecked(_radioButtonGroup1(midres)) Then
+            If IsRadioChecked(intRadios(tab)) Then
                 ' The choice is stored only when the international login value can be read;
                 ' otherwise the selection goes back to the CN button of the same tab.
-                If ReadRegistryValue(_globalRegistryKeys(midres), _globalSdkId, Nothing) IsNot Nothing Then
+                If ReadRegistryValue(_globalRegistryKeys(tab), _globalSdkId, Nothing) IsNot Nothing Then
                     ' The choice is written before SaveGameSettings runs for this tab.
-                    StoreTextValues(_accountSettings(midres), "Setting", "Local", "INT")
-                    SaveGameSettings(midres)
+                    StoreTextValues(_accountSettings(tab), "Setting", "Local", "INT")
+                    SaveGameSettings(tab)
                 Else
                     ' The flag is raised only around the revert, so the CN handler skips it and
                     ' keeps the saved setting as it was.
                     _ignoreEvents = True
-                    SetRadioChecked(_radioButtonGroup3(midres), True)
+                    SetRadioChecked(cnRadios(tab), True)
                     _ignoreEvents = False
                     ' The message asks the user to run and log into the game once, or to start
                     ' this tool as administrator.
@@ -43,19 +43,19 @@ Namespace AccountSwitcher.Forms
             If _ignoreEvents Then
                 Exit Sub
             End If
-            Dim midres As Integer
-            midres = GetTabSelectedIndex(GetTabControl(Me))
+            Dim tab As Integer
+            tab = GetTabSelectedIndex(GetTabControl(Me))
             ' This mirrors the international handler with the roles swapped: CN needs the China
             ' SDK value, and a failed check goes back to the INT button.
-            Static _radioButtonGroup2 As RadioButton() = New RadioButton() {GetSecondRadioButton(Me), GetFourthRadioButton(Me), GetSixthRadioButton(Me)}
-            Static _radioButtonGroup4 As RadioButton() = New RadioButton() {GetFirstRadioButton(Me), GetThirdRadioButton(Me), GetFifthRadioButton(Me)}
-            If IsRadioChecked(_radioButtonGroup2(midres)) Then
-                If ReadRegistryValue(_chinaRegistryKeys(midres), _chinaSdkId, Nothing) IsNot Nothing Then
-                    StoreTextValues(_accountSettings(midres), "Setting", "Local", "CN")
-                    SaveGameSettings(midres)
+            Static cnRadios As RadioButton() = New RadioButton() {GetSecondRadioButton(Me), GetFourthRadioButton(Me), GetSixthRadioButton(Me)}
+            Static intRadios As RadioButton() = New RadioButton() {GetFirstRadioButton(Me), GetThirdRadioButton(Me), GetFifthRadioButton(Me)}
+            If IsRadioChecked(cnRadios(tab)) Then
+                If ReadRegistryValue(_chinaRegistryKeys(tab), _chinaSdkId, Nothing) IsNot Nothing Then
+                    StoreTextValues(_accountSettings(tab), "Setting", "Local", "CN")
+                    SaveGameSettings(tab)
                 Else
                     _ignoreEvents = True
-                    SetRadioChecked(_radioButtonGroup4(midres), True)
+                    SetRadioChecked(intRadios(tab), True)
                     _ignoreEvents = False
                     ShowMessageBox("无法读取到游戏账户数据，请运行并登录一次游戏后再执行此程序！" & vbCrLf & "或者尝试以管理员权限运行此程序！", MsgBoxStyle.Exclamation, Nothing)
                 End If
@@ -66,32 +66,32 @@ Namespace AccountSwitcher.Forms
             If _ignoreEvents Then
                 Exit Sub
             End If
-            Dim midres As Integer
-            midres = GetTabSelectedIndex(GetTabControl(Me))
-            ' Index 0 holds the first, fourth and seventh checkboxes, one per tab, and the key
-            ' name sets which option is applied.
-            Static _checkBoxGroup2 As CheckBox() = New CheckBox() {GetFirstCheckBox(Me), GetFourthCheckBox(Me), GetSeventhCheckBox(Me)}
-            Call SaveCheckBoxSetting(_checkBoxGroup2(midres), "ExecWithAcc", midres)
+            Dim tab As Integer
+            tab = GetTabSelectedIndex(GetTabControl(Me))
+            ' boxes holds the first, fourth and seventh checkboxes, one per tab, and the key name
+            ' sets which option is applied.
+            Static boxes As CheckBox() = New CheckBox() {GetFirstCheckBox(Me), GetFourthCheckBox(Me), GetSeventhCheckBox(Me)}
+            Call SaveCheckBoxSetting(boxes(tab), "ExecWithAcc", tab)
         End Sub
 
         Private Sub ExecuteWithTask(ByVal sender As Object, ByVal e As System.EventArgs)
             If _ignoreEvents Then
                 Exit Sub
             End If
-            Dim midres As Integer
-            midres = GetTabSelectedIndex(GetTabControl(Me))
-            Static _checkBoxGroup3 As CheckBox() = New CheckBox() {GetSecondCheckBox(Me), GetFifthCheckBox(Me), GetEighthCheckBox(Me)}
-            Call SaveCheckBoxSetting(_checkBoxGroup3(midres), "ExecWithTsk", midres)
+            Dim tab As Integer
+            tab = GetTabSelectedIndex(GetTabControl(Me))
+            Static boxes As CheckBox() = New CheckBox() {GetSecondCheckBox(Me), GetFifthCheckBox(Me), GetEighthCheckBox(Me)}
+            Call SaveCheckBoxSetting(boxes(tab), "ExecWithTsk", tab)
         End Sub
 
-        Private Sub ExecuteWithClass(ByVal sender As Object, ByVal e As System.EventArgs)
+        Private Sub ExecuteWithClose(ByVal sender As Object, ByVal e As System.EventArgs)
             If _ignoreEvents Then
                 Exit Sub
             End If
-            Dim midres As Integer
-            midres = GetTabSelectedIndex(GetTabControl(Me))
-            Static _checkBoxGroup4 As CheckBox() = New CheckBox() {GetThirdCheckBox(Me), GetSixthCheckBox(Me), GetNinthCheckBox(Me)}
-            Call SaveCheckBoxSetting(_checkBoxGroup4(midres), "ExecWithCls", midres)
+            Dim tab As Integer
+            tab = GetTabSelectedIndex(GetTabControl(Me))
+            Static boxes As CheckBox() = New CheckBox() {GetThirdCheckBox(Me), GetSixthCheckBox(Me), GetNinthCheckBox(Me)}
+            Call SaveCheckBoxSetting(boxes(tab), "ExecWithCls", tab)
         End Sub
 
         Friend Shared Sub StartApplication()

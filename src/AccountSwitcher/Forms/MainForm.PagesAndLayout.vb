@@ -66,7 +66,7 @@ Namespace AccountSwitcher.Forms
             End If
         End Sub
 
-        Private Sub OnNavigatedHandler(ByVal sender As Object, ByVal e As BrowserControls.WebBrowserEvents.NavigationEventArgs)
+        Private Sub OnNewWindowHandler(ByVal sender As Object, ByVal e As BrowserControls.WebBrowserEvents.NavigationEventArgs)
             If IsWebAddress(ReadWrappedValue(e)) Then
                 StartProcess(ReadWrappedValue(e))
             End If
