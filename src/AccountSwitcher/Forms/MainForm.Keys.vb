@@ -6,22 +6,22 @@ Partial Friend Class MainForm
 	Private _accountLists As ListBox()
 	Private _webExt As TalriTra.WebExt
 
-	Private Sub HandleKeyDown(ByVal e As Object, ByVal o As KeyEventArgs)
+	Private Sub HandleKeyDown(ByVal sender As Object, ByVal e As KeyEventArgs)
 
 		' shortcuts only work without modifier keys
-		If GetKeyModifiers(o) <> Keys.None Then
+		If GetKeyModifiers(e) <> Keys.None Then
 			Exit Sub
 		End If
 
-		Select Case GetKeyCode(o)
+		Select Case GetKeyCode(e)
 
 		Case Keys.F1 ' open the page of the current tab
-			Dim s As Integer = GetTabSelectedIndex(GetTabControl(Me))
+			Dim tab As Integer = GetTabSelectedIndex(GetTabControl(Me))
 			' Only tabs 0 to 2 index the per-account arrays. Tab 3 uses the fourth browser and the
 			' about address, and a higher index does nothing.
-			If s < 3 Then
-				_browsers(s).Navigate(_pageUrls(s))
-			ElseIf s = 3 Then
+			If tab < 3 Then
+				_browsers(tab).Navigate(_pageUrls(tab))
+			ElseIf tab = 3 Then
 				WebBrowserExt4.Navigate(_aboutUrl)
 			End If
 
@@ -29,11 +29,11 @@ Partial Friend Class MainForm
 			Call ApplyPageScript()
 
 		Case Keys.F3 ' open the selected wallpaper
-			Dim s As Integer = GetTabSelectedIndex(GetTabControl(Me))
-			If s < 3 Then
+			Dim tab As Integer = GetTabSelectedIndex(GetTabControl(Me))
+			If tab < 3 Then
 				' The stored wallpaper path is forwarded only if that file exists.
-				If FileExists(_webExt._selectedWallpapers(s)) Then
-					ShellLinks.ShellLinkHelper.OpenFolderAndSelect(_webExt._selectedWallpapers(s))
+				If FileExists(_webExt._selectedWallpapers(tab)) Then
+					ShellLinks.ShellLinkHelper.OpenFolderAndSelect(_webExt._selectedWallpapers(tab))
 				End If
 			End If
 
@@ -51,15 +51,15 @@ Partial Friend Class MainForm
 			If IsControlFocused(GetThirdListBox(Me)) Then
 				Exit Sub
 			End If
-			Dim s As Integer = GetTabSelectedIndex(GetTabControl(Me))
-			If s < 3 Then
-				_browsers(s).Navigate(_browsers(s).Url)
+			Dim tab As Integer = GetTabSelectedIndex(GetTabControl(Me))
+			If tab < 3 Then
+				_browsers(tab).Navigate(_browsers(tab).Url)
 			End If
 
 		Case Keys.F6
-			Dim s As Integer = GetTabSelectedIndex(GetTabControl(Me))
-			If s < 3 Then
-				FocusControl(_accountLists(s))
+			Dim tab As Integer = GetTabSelectedIndex(GetTabControl(Me))
+			If tab < 3 Then
+				FocusControl(_accountLists(tab))
 			End If
 
 		Case Keys.F4
@@ -86,57 +86,57 @@ Partial Friend Class MainForm
 
 	End Sub
 
-	Private Sub HandlePreviewKeyDown(ByVal e As Object, ByVal o As PreviewKeyDownEventArgs)
+	Private Sub HandlePreviewKeyDown(ByVal sender As Object, ByVal e As PreviewKeyDownEventArgs)
 
 		' The index is read once, so after a tab step below, focus still goes to the entry of the
 		' tab that was selected before the step.
-		Dim s As Integer = GetTabSelectedIndex(GetTabControl(Me))
+		Dim tab As Integer = GetTabSelectedIndex(GetTabControl(Me))
 
-		If GetPreviewModifiers(o) = Keys.None Then
-			Select Case GetPreviewKeyCode(o)
+		If GetPreviewModifiers(e) = Keys.None Then
+			Select Case GetPreviewKeyCode(e)
 
 			Case Keys.F1
-				SetIsInputKey(o, True)
-				If s < 3 Then
-					_browsers(s).Navigate(_pageUrls(s))
-				ElseIf s = 3 Then
+				SetIsInputKey(e, True)
+				If tab < 3 Then
+					_browsers(tab).Navigate(_pageUrls(tab))
+				ElseIf tab = 3 Then
 					WebBrowserExt4.Navigate(_aboutUrl)
 				End If
 
 			Case Keys.F2
-				SetIsInputKey(o, True)
+				SetIsInputKey(e, True)
 				Call ApplyPageScript()
 
 			Case Keys.F3
-				If s < 3 Then
-					SetIsInputKey(o, True)
-					If FileExists(_webExt._selectedWallpapers(s)) Then
-						ShellLinks.ShellLinkHelper.OpenFolderAndSelect(_webExt._selectedWallpapers(s))
+				If tab < 3 Then
+					SetIsInputKey(e, True)
+					If FileExists(_webExt._selectedWallpapers(tab)) Then
+						ShellLinks.ShellLinkHelper.OpenFolderAndSelect(_webExt._selectedWallpapers(tab))
 					End If
 				End If
 
 			Case Keys.F4
-				SetIsInputKey(o, True)
+				SetIsInputKey(e, True)
 				Call ToggleHideContext()
 
 			Case Keys.F5
-				If s < 3 Then
-					SetIsInputKey(o, True)
-					_browsers(s).Navigate(_browsers(s).Url)
+				If tab < 3 Then
+					SetIsInputKey(e, True)
+					_browsers(tab).Navigate(_browsers(tab).Url)
 				End If
 
 			Case Keys.F6
-				If s < 3 Then
-					FocusControl(_accountLists(s))
+				If tab < 3 Then
+					FocusControl(_accountLists(tab))
 				End If
 
 			Case Keys.F8
-				SetIsInputKey(o, True)
+				SetIsInputKey(e, True)
 				Call _webExt.LoadWallpaperFiles()
 				Call PlayBeep()
 
 			Case Keys.F11
-				SetIsInputKey(o, True)
+				SetIsInputKey(e, True)
 				Call StoreWindowBounds()
 				SetWindowState(Me, If(GetWindowState(Me) = FormWindowState.Maximized, FormWindowState.Normal, FormWindowState.Maximized))
 
@@ -153,29 +153,29 @@ Partial Friend Class MainForm
 				SetTabSelectedIndex(GetTabControl(Me), 3)
 
 			Case Keys.Enter
-				If s < 3 Then
+				If tab < 3 Then
 					' form fields in the page keep the key themselves
 					Dim tags As String() = {"INPUT", "TEXTAREA", "SELECT", "BUTTON"}
-					Dim tagName As String = GetElementTagName(GetActiveElement(GetBrowserDocument(_browsers(s))))
+					Dim tagName As String = GetElementTagName(GetActiveElement(GetBrowserDocument(_browsers(tab))))
 					' Enter goes to the account entry only when the page's focused element is not
 					' a form field.
 					If Not tags.Contains(tagName) Then
-						SetIsInputKey(o, True)
-						FocusControl(_accountLists(s))
+						SetIsInputKey(e, True)
+						FocusControl(_accountLists(tab))
 						SendKeystrokes("{ENTER}")
 					End If
 				End If
 
 			Case Keys.Up, Keys.Down
-				If s < 3 Then
+				If tab < 3 Then
 					Dim tags As String() = {"INPUT", "TEXTAREA", "SELECT", "BUTTON"}
-					Dim tagName As String = GetElementTagName(GetActiveElement(GetBrowserDocument(_browsers(s))))
+					Dim tagName As String = GetElementTagName(GetActiveElement(GetBrowserDocument(_browsers(tab))))
 					' Arrow keys are moved to the account entry only when the page's focused
 					' element is not a form field.
 					If Not tags.Contains(tagName) Then
-						SetIsInputKey(o, True)
-						FocusControl(_accountLists(s))
-						SendKeystrokes(If(GetPreviewKeyCode(o) = Keys.Up, "{UP}", "{DOWN}"))
+						SetIsInputKey(e, True)
+						FocusControl(_accountLists(tab))
+						SendKeystrokes(If(GetPreviewKeyCode(e) = Keys.Up, "{UP}", "{DOWN}"))
 					End If
 				End If
 
@@ -183,26 +183,26 @@ Partial Friend Class MainForm
 		End If
 
 		' Ctrl+Tab and Ctrl+Shift+Tab switch tabs
-		If GetPreviewCtrlPressed(o) And GetPreviewShiftPressed(o) And GetPreviewKeyCode(o) = Keys.Tab Then
-			SetIsInputKey(o, True)
-			If s < 3 Then
-				FocusControl(_accountLists(s))
+		If GetPreviewCtrlPressed(e) And GetPreviewShiftPressed(e) And GetPreviewKeyCode(e) = Keys.Tab Then
+			SetIsInputKey(e, True)
+			If tab < 3 Then
+				FocusControl(_accountLists(tab))
 			End If
 			StepSelection(True)
-		ElseIf GetPreviewCtrlPressed(o) And GetPreviewKeyCode(o) = Keys.Tab Then
-			SetIsInputKey(o, True)
-			If s < 3 Then
-				FocusControl(_accountLists(s))
+		ElseIf GetPreviewCtrlPressed(e) And GetPreviewKeyCode(e) = Keys.Tab Then
+			SetIsInputKey(e, True)
+			If tab < 3 Then
+				FocusControl(_accountLists(tab))
 			End If
 			StepSelection(False)
 		End If
 
 	End Sub
 
-	' selects the previous (e = True) or next tab, wrapping around
-	Private Sub StepSelection(Optional ByVal e As Boolean = False)
+	' selects the previous (backward = True) or next tab, wrapping around
+	Private Sub StepSelection(Optional ByVal backward As Boolean = False)
 
-		If e Then
+		If backward Then
 			' Stepping back from the first tab wraps to the last. With 4 tabs, index 0 becomes 3.
 			SetTabSelectedIndex(GetTabControl(Me), If(GetTabSelectedIndex(GetTabControl(Me)) - 1 < 0, GetTabCount(GetTabControl(Me)) - 1, GetTabSelectedIndex(GetTabControl(Me)) - 1))
 		Else
