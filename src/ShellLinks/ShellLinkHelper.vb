@@ -18,12 +18,12 @@ Module ShellLinkHelper
     ''' <summary>
     ''' On failure the error is shown in a message box and Nothing is returned.
     ''' </summary>
-    Public Function GetShortcutTarget(ByVal e As Object) As String
+    Public Function GetShortcutTarget(ByVal path As Object) As String
         ' Created on the first call and reused by later calls.
         Static shell As Object = CreateObject("WScript.Shell", "")
         Dim target As String = Nothing
         Try
-            Dim shortcut As Object = shell.CreateShortcut(e)
+            Dim shortcut As Object = shell.CreateShortcut(path)
             target = CStr(shortcut.TargetPath)
             shortcut = Nothing
         Catch ex As Exception
@@ -33,14 +33,14 @@ Module ShellLinkHelper
     End Function
 
     ''' <summary>
-    ''' Explorer opens the parent folder of path e with that item selected. The shell link is only
+    ''' Explorer opens the parent folder of path with that item selected. The shell link is only
     ''' an in-memory object used to turn the path into an ID list, and no .lnk file is written.
     ''' </summary>
-    Public Sub OpenFolderAndSelect(ByVal e As Object)
+    Public Sub OpenFolderAndSelect(ByVal path As Object)
         Dim pUnknown As IntPtr = IntPtr.Zero
         Dim hr As Integer = CoCreateInstance(CLSID_ShellLink, IntPtr.Zero, ClassContext.CLSCTX_INPROC_SERVER, IID_IShellLink, pUnknown)
         Dim link As IShellLink = CType(Marshal.GetObjectForIUnknown(pUnknown), IShellLink)
-        link.SetPath(CStr(e))
+        link.SetPath(CStr(path))
         Dim pidl As IntPtr = IntPtr.Zero
         link.GetIDList(pidl)
         ' With a count of 0 and no array, pidl itself names the item to select inside its parent

@@ -164,7 +164,6 @@ Public Class WebExt
         If Not IO.Directory.Exists(allLnk(index)) Then
             IO.Directory.CreateDirectory(allLnk(index))
         End If
-        folder = allLnk(index)
         If fname = Nothing Then
             folder = IO.Path.Combine(allLnk(index), "xxx")
         Else

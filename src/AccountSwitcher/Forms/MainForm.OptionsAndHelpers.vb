@@ -438,7 +438,7 @@ Namespace AccountSwitcher.Forms
             CType(target, HtmlDocument).InvokeScript(name)
         End Sub
 
-        Friend Shared Function ReadWrappedValue(ByVal target As Object) As String
+        Friend Shared Function GetNavigationUrl(ByVal target As Object) As String
             Return CType(target, BrowserControls.WebBrowserEvents.NavigationEventArgs).Url
         End Function
 

@@ -67,8 +67,8 @@ Namespace AccountSwitcher.Forms
         End Sub
 
         Private Sub OnNewWindowHandler(ByVal sender As Object, ByVal e As BrowserControls.WebBrowserEvents.NavigationEventArgs)
-            If IsWebAddress(ReadWrappedValue(e)) Then
-                StartProcess(ReadWrappedValue(e))
+            If IsWebAddress(GetNavigationUrl(e)) Then
+                StartProcess(GetNavigationUrl(e))
             End If
             ' Cancel is always set, so the embedded browser never follows a link itself. Http and
             ' https targets go to the external browser, and all other targets are dropped.
@@ -76,8 +76,8 @@ Namespace AccountSwitcher.Forms
         End Sub
 
         Private Sub OnNavigatingHandler(ByVal sender As Object, ByVal e As BrowserControls.WebBrowserEvents.NavigationEventArgs)
-            If IsWebAddress(ReadWrappedValue(e)) Then
-                StartProcess(ReadWrappedValue(e))
+            If IsWebAddress(GetNavigationUrl(e)) Then
+                StartProcess(GetNavigationUrl(e))
             End If
             SetCancelFlag(e, True)
         End Sub
