@@ -3,6 +3,7 @@ Option Compare Text
 Namespace AccountSwitcher.Forms
 Partial Friend Class MainForm
     Inherits Form
+
     Private _settings As IniParsing.IniFile
     Private _genshinSettings As IniParsing.IniFile
     Private _starRailSettings As IniParsing.IniFile

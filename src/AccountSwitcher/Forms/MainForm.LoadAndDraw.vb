@@ -6,6 +6,7 @@ Imports IniParsing
 Namespace AccountSwitcher.Forms
 Partial Class MainForm
     Inherits System.Windows.Forms.Form
+
     Private Sub ApplyWebOnlineSetting()
         Dim webOnline As String
         Dim num As Integer
